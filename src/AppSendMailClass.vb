@@ -127,7 +127,7 @@ Public Class AppSendMailClass
                     smtp.UserName = .Thread("txtMailServerSmtpAuthUser").DataValue("Text")
                     ' The password is stored encrypted in the settings and decrypted only here,
                     ' just before sending.
-                    smtp.Password = CryptRc4Class.DecryptString(.Thread("txtMailServerSmtpAuthPassword").DataValue("Text"), "SMTP_PASSWORD_KEY_PLACEHOLDER")
+                    smtp.Password = CryptRc4Class.DecryptString(.Thread("txtMailServerSmtpAuthPassword").DataValue("Text"), AppMacroClass.SMTP_PASS)
                 Else
                     smtp.AuthMethod = SmtpClass.SmtpAuthMethod.None
                 End If

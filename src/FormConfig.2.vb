@@ -16,7 +16,7 @@ Partial Public Class FormConfig
     ''' <remarks></remarks>
     Private WithEvents mMsg As MessageControlClass
 
-    Private Sub FormConfig_FormClosed(sender As Object, e As FormClosedEventArgs)
+    Private Sub FormConfig_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
         Try
             ' Personal form settings are saved before the rollback is issued.
             SaveFormSetting()
@@ -46,7 +46,7 @@ Partial Public Class FormConfig
     ''' <param name="sender"></param>
     ''' <param name="e"></param>
     ''' <remarks></remarks>
-    Private Sub frmTreeConnfig_Load(sender As Object, e As System.EventArgs)
+    Private Sub frmTreeConnfig_Load(sender As Object, e As System.EventArgs) Handles MyBase.Load
         Try
             '画面サイズ設定
             Me.Width = 640

@@ -1,0 +1,118 @@
+Public Class MainWindowTests
+    Implements IDisposable
+    Private ReadOnly mDir As String = Path.Combine(Path.GetTempPath(), "MainWindowTests", Guid.NewGuid.ToString("N"))
+
+    Public Sub New()
+        Directory.CreateDirectory(mDir)
+        gConfig = New TreeDBClass(Path.Combine(mDir, "Proc.ini"))
+        gFormMessage = New FormMessage
+        gFormMain = New FormMain
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        gFormMain.Dispose()
+        gFormMessage.Dispose()
+    End Sub
+
+    ' A tree node as the settings window saves it: Text, Tag, ThreadType=Node and the Tag's value thread.
+    Private Shared Function Node(vParent As TreeDBClass, vKey As String, vTag As String, vText As String) As TreeDBClass
+        Dim lNode As TreeDBClass = vParent.CreateThread(vKey)
+        lNode.AddData(vText, "Text")
+        lNode.AddData(vTag, "Tag")
+        lNode.AddData("Node", "ThreadType")
+        lNode.CreateThread(vTag)
+        Return lNode
+    End Function
+
+    Private Shared Sub SetValue(vType As TreeDBClass, vControl As String, vName As String, vValue As String)
+        vType.CreateThread(vControl).AddData(vValue, vName)
+    End Sub
+
+    ' \Home\BatchList\Batch with an interval of 10 seconds and no log files.
+    Private Function AddBatch() As TreeDBClass
+        Dim lHome As TreeDBClass = Node(gConfig, "Home", "HomeType", "共通設定")
+        SetValue(lHome.Thread("HomeType"), "chkCommonEndQuestion", "Checked", "False")
+        Dim lType As TreeDBClass = Node(Node(lHome, "BatchList", "BatchListType", "バッチ設定"), "Batch", "BatchType", "バッチ1").Thread("BatchType")
+        For Each lName As String In {"chkWriteLogNoFile", "chkLoopFileSort", "chkLoopFileErrCatch", "rdoScheduleTime"}
+            SetValue(lType, lName, "Checked", "False")
+        Next
+        SetValue(lType, "cboBatchLog", "SelectedValue", "None")
+        SetValue(lType, "rdoScheduleInterval", "Checked", "True")
+        SetValue(lType, "txtIntervalHour", "Text", "00")
+        SetValue(lType, "txtIntervalMinute", "Text", "00")
+        SetValue(lType, "txtIntervalSecond", "Text", "10")
+        Return lType
+    End Function
+
+    <Fact>
+    Public Sub MainWindowOpensWithLogListMenuAndTimerStartOption()
+        SetValue(AddBatch().Parent.Parent.Parent.Thread("HomeType"), "chkCommonTimerStart", "Checked", "True")
+        gFormMain.Show()
+        Assert.True(gFormMain.Visible)
+        Assert.Equal({"Time", "Message", "File"}, gFormMain.livLog.Columns.Cast(Of ColumnHeader).Select(Function(c) c.Name).ToArray)
+        Assert.Equal({"設定(&S)", "開始(&R)", "停止(&T)", "キャンセル(&C)", "終了(&X)"},
+                     gFormMain.MenuStrip1.Items.Cast(Of ToolStripItem).Select(Function(i) i.Text).ToArray)
+        ' chkCommonTimerStart started the monitoring at launch.
+        Assert.True(gFormMain.Timer1.Enabled)
+        Assert.False(gFormMain.mnuStart.Enabled)
+        gFormMain.Close()
+        Assert.False(gFormMain.Visible)
+    End Sub
+
+    <Fact>
+    Public Sub BatchMovesTheFilesOfItsWatchFolderWithSubfolders()
+        Dim lIn As String = Path.Combine(mDir, "in"), lOut As String = Path.Combine(mDir, "out")
+        Directory.CreateDirectory(Path.Combine(lIn, "sub"))
+        Directory.CreateDirectory(lOut)
+        File.WriteAllText(Path.Combine(lIn, "a.tif"), "a")
+        File.WriteAllText(Path.Combine(lIn, "sub", "b.xdw"), "b")
+        File.WriteAllText(Path.Combine(lIn, "c.txt"), "c")
+        Dim lType As TreeDBClass = AddBatch()
+        Dim lRow As TreeDBClass = lType.CreateThread("livWatchFolder").CreateThread("ListViewItem").CreateThread(lIn)
+        lRow.AddData(lIn, "Text")
+        lRow.CreateThread("SubItem").AddData("*.tif;*.xdw;", "File")
+        lRow.Thread("SubItem").AddData("する", "UnderFolder")
+        Dim lMove As TreeDBClass = Node(lType.Parent, "FileMove", "FileMoveType", "ファイル移動").Thread("FileMoveType")
+        SetValue(lMove, "txtMoveCopyFolderTo", "Text", lOut)
+        SetValue(lMove, "chkMoveCopyRename", "Checked", "False")
+        SetValue(lMove, "cboMoveCopyOverlap", "SelectedValue", "AddSeqNo")
+
+        gFormMain.Show()
+        gFormMain.RunBatch("Batch")
+        Application.DoEvents()
+
+        Assert.Equal({"a.tif", "b.xdw"}, Directory.GetFiles(lOut).Select(Function(f) Path.GetFileName(f)).OrderBy(Function(f) f).ToArray)
+        Assert.True(File.Exists(Path.Combine(lIn, "c.txt")))
+        Dim lMessages = gFormMain.livLog.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems("Message").Text).ToList
+        Assert.Contains("バッチ1:開始", lMessages)
+        Assert.Contains(lMessages, Function(m) m.StartsWith("バッチ1:終了"))
+        Assert.Equal(2, gFormMain.ProgressBar1.Maximum)
+        gFormMain.Close()
+    End Sub
+
+    <Fact>
+    Public Sub IntervalIsDueAfterItsTimeOutsideTheExcludedRanges()
+        Dim lType As TreeDBClass = AddBatch()
+        lType.CreateThread("lstOutInterval").CreateThread("Items").AddData("12:00～13:00", "1")
+        Dim lDay As Date = #2024-05-01#
+        Assert.Equal({"Batch"}, gFormMain.GetDueBatchKeys(lDay.AddHours(10)).ToArray)
+        Assert.Empty(gFormMain.GetDueBatchKeys(lDay.AddHours(10).AddSeconds(9)))
+        Assert.Equal({"Batch"}, gFormMain.GetDueBatchKeys(lDay.AddHours(10).AddSeconds(10)).ToArray)
+        Assert.Empty(gFormMain.GetDueBatchKeys(lDay.AddHours(12.5)))
+        Assert.Equal({"Batch"}, gFormMain.GetDueBatchKeys(lDay.AddHours(13)).ToArray)
+    End Sub
+
+    <Fact>
+    Public Sub TimeListIsDueOnceWithinEachListedMinute()
+        Dim lType As TreeDBClass = AddBatch()
+        SetValue(lType, "rdoScheduleInterval", "Checked", "False")
+        SetValue(lType, "rdoScheduleTime", "Checked", "True")
+        lType.CreateThread("lstTime").CreateThread("Items").AddData("09:00", "1")
+        Dim lAt As Date = #2024-05-01 09:00:00#
+        Assert.Empty(gFormMain.GetDueBatchKeys(lAt.AddSeconds(-1)))
+        Assert.Equal({"Batch"}, gFormMain.GetDueBatchKeys(lAt.AddSeconds(10)).ToArray)
+        Assert.Empty(gFormMain.GetDueBatchKeys(lAt.AddSeconds(50)))
+        Assert.Empty(gFormMain.GetDueBatchKeys(lAt.AddMinutes(1)))
+        Assert.Equal({"Batch"}, gFormMain.GetDueBatchKeys(lAt.AddDays(1)).ToArray)
+    End Sub
+End Class
