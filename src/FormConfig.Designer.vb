@@ -83,8 +83,8 @@ Partial Class FormConfig
     End Sub
 
     'メモ: 以下のプロシージャは Windows フォーム デザイナーで必要です。
-    ' Containers are sized before their children are added, so the anchors keep the distances
-    ' laid out here when the window is resized.
+    ' Containers (tab pages too) are sized before their children are added, so the anchors keep
+    ' the distances laid out here when the window is resized.
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
         Dim aTLR As AnchorStyles = AnchorStyles.Top Or AnchorStyles.Left Or AnchorStyles.Right
@@ -130,9 +130,9 @@ Partial Class FormConfig
         '共通設定
         Me.tabCommon = New TabControl With {.Name = "tabCommon", .Dock = DockStyle.Fill}
         Me.PanelHome.Controls.Add(Me.tabCommon)
-        Me.tabCommonMain = New TabPage With {.Name = "tabCommonMain", .Text = "一般"}
-        Me.tabGlobalData = New TabPage With {.Name = "tabGlobalData", .Text = "グローバルデータ"}
-        Me.tabCommonLog = New TabPage With {.Name = "tabCommonLog", .Text = "ログ"}
+        Me.tabCommonMain = New TabPage With {.Name = "tabCommonMain", .Text = "一般", .Bounds = New Rectangle(4, 22, 452, 350)}
+        Me.tabGlobalData = New TabPage With {.Name = "tabGlobalData", .Text = "グローバルデータ", .Bounds = New Rectangle(4, 22, 452, 350)}
+        Me.tabCommonLog = New TabPage With {.Name = "tabCommonLog", .Text = "ログ", .Bounds = New Rectangle(4, 22, 452, 350)}
         Me.tabCommon.TabPages.AddRange(New TabPage() {Me.tabCommonMain, Me.tabGlobalData, Me.tabCommonLog})
         Me.chkCommonNotListClearBeforeSearch = New CheckBox With {.Name = "chkCommonNotListClearBeforeSearch", .Text = "検索前に一覧をクリアしない", .Location = New Point(12, 10), .AutoSize = True}
         Me.chkCommonIconDisable = New CheckBox With {.Name = "chkCommonIconDisable", .Text = "状態アイコンを表示しない", .Location = New Point(12, 34), .AutoSize = True}
@@ -223,10 +223,10 @@ Partial Class FormConfig
         'バッチ
         Me.tabBatch = New TabControl With {.Name = "tabBatch", .Dock = DockStyle.Fill}
         Me.PanelBatch.Controls.Add(Me.tabBatch)
-        Me.tabSearch = New TabPage With {.Name = "tabSearch", .Text = "フォルダ監視"}
-        Me.tabSchedule = New TabPage With {.Name = "tabSchedule", .Text = "実行スケジュール"}
-        Me.tabBatchMain = New TabPage With {.Name = "tabBatchMain", .Text = "ファイル処理"}
-        Me.tabBatchLog = New TabPage With {.Name = "tabBatchLog", .Text = "ログ"}
+        Me.tabSearch = New TabPage With {.Name = "tabSearch", .Text = "フォルダ監視", .Bounds = New Rectangle(4, 22, 452, 350)}
+        Me.tabSchedule = New TabPage With {.Name = "tabSchedule", .Text = "実行スケジュール", .Bounds = New Rectangle(4, 22, 452, 350)}
+        Me.tabBatchMain = New TabPage With {.Name = "tabBatchMain", .Text = "ファイル処理", .Bounds = New Rectangle(4, 22, 452, 350)}
+        Me.tabBatchLog = New TabPage With {.Name = "tabBatchLog", .Text = "ログ", .Bounds = New Rectangle(4, 22, 452, 350)}
         Me.tabBatch.TabPages.AddRange(New TabPage() {Me.tabSearch, Me.tabSchedule, Me.tabBatchMain, Me.tabBatchLog})
 
         'フォルダ監視
@@ -351,8 +351,8 @@ Partial Class FormConfig
         'メール送信
         Me.tabSendMail = New TabControl With {.Name = "tabSendMail", .Dock = DockStyle.Fill}
         Me.PanelSendMail.Controls.Add(Me.tabSendMail)
-        Me.TabPage1 = New TabPage With {.Name = "TabPage1", .Text = "メール"}
-        Me.TabPage2 = New TabPage With {.Name = "TabPage2", .Text = "送信単位・添付"}
+        Me.TabPage1 = New TabPage With {.Name = "TabPage1", .Text = "メール", .Bounds = New Rectangle(4, 22, 452, 350)}
+        Me.TabPage2 = New TabPage With {.Name = "TabPage2", .Text = "送信単位・添付", .Bounds = New Rectangle(4, 22, 452, 350)}
         Me.tabSendMail.TabPages.AddRange(New TabPage() {Me.TabPage1, Me.TabPage2})
         Me.Label36 = New Label With {.Name = "Label36", .Text = "送信サーバー", .Location = New Point(8, 10), .AutoSize = True}
         Me.cboSendMailSmtpServer = New ComboBox With {.Name = "cboSendMailSmtpServer", .DropDownStyle = ComboBoxStyle.DropDownList, .Bounds = New Rectangle(90, 7, 200, 20)}

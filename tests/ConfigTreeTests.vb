@@ -148,5 +148,10 @@ Public Class ConfigTreeTests
         Assert.Equal("edited", lText.Text)
         Assert.Equal("init FileMoveType,init FileMoveType,init FileMoveType,load edited", String.Join(",", lOrder))
         Assert.Equal("edited", mData.ThreadOfPath("\Home\BatchList\Batch\FileMove\FileMoveType\txtValue").DataValue("Text"))
+        ' a removed node's panel is not saved again when the selection moves on
+        Dim lPath = mCtrl.GetFullPathOfKey(lFirst)
+        mCtrl.RemovePanel(mData, lPath)
+        mCtrl.ChangePanel(mForm, lSecond, mData)
+        Assert.False(mData.ExistsOfPath(lPath))
     End Sub
 End Class

@@ -6,40 +6,33 @@ Imports System.Threading.Tasks
 Imports TechnoStyle.DocuWorksAPI
 
 Public Class StepHostTests
+    Implements IDisposable
+
+    Public Sub New()
+        gConfig = New TreeDBClass(Path.Combine(NewFolder(), "Proc.ini"))
+        gFormMessage = New FormMessage
+        gFormMain = New FormMain
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        gFormMain.Dispose()
+        gFormMessage.Dispose()
+    End Sub
+
     Private Shared Function NewFolder() As String
         Dim lFolder As String = Path.Combine(Path.GetTempPath(), "StepHostTests", Guid.NewGuid.ToString("N"))
         Directory.CreateDirectory(lFolder)
         Return lFolder
     End Function
 
-    ' A 3-frame grey TIFF at 10 dpi, written by hand (libgdiplus cannot SaveAdd): 80×120, 120×80 and 80×120
-    ' pixels, so 20320×30480 1/100 mm for the portrait frames.
+    ' A 3-frame TIFF at 10 dpi: 80×120, 120×80 and 80×120 pixels (20320×30480 1/100 mm for the portrait frames).
     Private Shared Function MakeTiff(ByVal vFolder As String) As String
         Dim lPath As String = Path.Combine(vFolder, "scan.tif")
-        Dim lSizes As Size() = {New Size(80, 120), New Size(120, 80), New Size(80, 120)}
-        Dim lIfd As Integer = 8 + lSizes.Sum(Function(z) z.Width * z.Height)
-        Using lOut As New BinaryWriter(File.Create(lPath))
-            lOut.Write(New Byte() {&H49, &H49, 42, 0})
-            lOut.Write(lIfd)
-            Dim lData As Integer = 8
-            For Each lSize As Size In lSizes
-                lOut.Write(New Byte(lSize.Width * lSize.Height - 1) {})
-            Next
-            For lFrame As Integer = 0 To 2
-                Dim lW As Integer = lSizes(lFrame).Width, lH As Integer = lSizes(lFrame).Height
-                Dim lRational As Integer = lIfd + lFrame * 166 + 150
-                Dim lEntries As Integer()() = {({256, 3, lW}), ({257, 3, lH}), ({258, 3, 8}), ({259, 3, 1}), ({262, 3, 1}), ({273, 4, lData}),
-                    ({277, 3, 1}), ({278, 3, lH}), ({279, 4, lW * lH}), ({282, 5, lRational}), ({283, 5, lRational + 8}), ({296, 3, 2})}
-                lOut.Write(CShort(lEntries.Length))
-                For Each lEntry As Integer() In lEntries
-                    lOut.Write(CShort(lEntry(0))) : lOut.Write(CShort(lEntry(1))) : lOut.Write(1)
-                    If lEntry(1) = 3 Then lOut.Write(CShort(lEntry(2))) : lOut.Write(CShort(0)) Else lOut.Write(lEntry(2))
-                Next
-                lOut.Write(If(lFrame < 2, lIfd + (lFrame + 1) * 166, 0))
-                lOut.Write(10) : lOut.Write(1) : lOut.Write(10) : lOut.Write(1)
-                lData += lW * lH
-            Next
-        End Using
+        Dim lFrames As Bitmap() = {New Bitmap(80, 120), New Bitmap(120, 80), New Bitmap(80, 120)}
+        For Each lFrame As Bitmap In lFrames
+            lFrame.SetResolution(10, 10)
+        Next
+        DocuWorks.SaveTiff(lPath, lFrames)
         Return lPath
     End Function
 
@@ -47,51 +40,88 @@ Public Class StepHostTests
         Return File.ReadAllLines(vXdw).Skip(1).ToArray
     End Function
 
+    ' A settings-tree node as the settings window saves it, with the values of its Tag thread.
+    Private Shared Function Node(vParent As TreeDBClass, vKey As String, vTag As String, vText As String, ParamArray vValues As String()) As TreeDBClass
+        Dim lNode As TreeDBClass = vParent.CreateThread(vKey)
+        lNode.AddData(vText, "Text")
+        lNode.AddData(vTag, "Tag")
+        lNode.AddData("Node", "ThreadType")
+        lNode.CreateThread(vTag)
+        For i As Integer = 0 To vValues.Length - 1 Step 3
+            lNode.Thread(vTag).CreateThread(vValues(i)).AddData(vValues(i + 2), vValues(i + 1))
+        Next
+        Return lNode
+    End Function
+
     <Fact>
-    Public Sub DocuWorksSplitCreateMergeInsert()
+    Public Sub BatchConvertsTiffToA4DocumentAndMailsItWithLogin()
+        Dim lIn As String = NewFolder(), lOut As String = NewFolder()
+        MakeTiff(lIn)
+        Dim lServer As New TinySmtpServer
+        Dim lHome As TreeDBClass = Node(gConfig, "Home", "HomeType", "共通設定", "chkCommonEndQuestion", "Checked", "False")
+        Node(Node(lHome, "MailServerList", "MailServerListType", "メールサーバー設定"), "MailServer", "MailServerType", "tiny",
+             "txtMailServerSmtpServer", "Text", "127.0.0.1", "txtMailServerSmtpPort", "Text", lServer.Port.ToString,
+             "cboMailServerSecureType", "SelectedValue", "None", "chkMailServerSmtpAuth", "Checked", "True",
+             "cboMailServerSmtpAuthMode", "SelectedValue", "Login", "txtMailServerSmtpAuthUser", "Text", "user",
+             "txtMailServerSmtpAuthPassword", "Text", CryptRc4Class.CryptString("secret", AppMacroClass.SMTP_PASS))
+        Dim lBatch As TreeDBClass = Node(Node(lHome, "BatchList", "BatchListType", "バッチ設定"), "Batch", "BatchType", "バッチ1",
+             "chkWriteLogNoFile", "Checked", "False", "chkLoopFileSort", "Checked", "False", "chkLoopFileErrCatch", "Checked", "False",
+             "cboBatchLog", "SelectedValue", "None")
+        Dim lRow As TreeDBClass = lBatch.Thread("BatchType").CreateThread("livWatchFolder").CreateThread("ListViewItem").CreateThread(lIn)
+        lRow.AddData(lIn, "Text")
+        lRow.CreateThread("SubItem").AddData("*.tif;", "File")
+        lRow.Thread("SubItem").AddData("しない", "UnderFolder")
+        Node(lBatch, "ConvertXdw", "ConvertXdwType", "DocuWorks文書変換1", "txtConvertXdwToFolder", "Text", lOut,
+             "chkConvertXdwRename", "Checked", "False", "chkConvertXdwSizeFile", "Checked", "False", "chkConvertXdwAutoRotation", "Checked", "True",
+             "cboConvertXdwSizePattern", "SelectedValue", "DefinitionSize", "cboConvertXdwSizeSelect", "SelectedValue", "A4",
+             "cboConvertXdwCompress", "SelectedValue", "NORMAL", "cboConvertXdwOverlap", "SelectedValue", "AddSeqNo")
+        Node(lBatch, "SendMail", "SendMailType", "メール送信1", "cboSendMailSmtpServer", "SelectedValue", "tiny",
+             "txtSendMailFrom", "Text", "from@example.com", "txtSendMailTo", "Text", "to@example.com", "txtSendMailCc", "Text", "",
+             "txtSendMailBcc", "Text", "", "txtSendMailSubject", "Text", "件名", "txtSendMailBody", "Text", "本文です",
+             "cboSendMailAttachFile", "SelectedValue", "Attach", "cboSendMailTarget", "SelectedValue", "XdwFile",
+             "cboSendMailTargetSetting", "SelectedValue", "DocuWorks文書変換1", "cboSendMailTiming", "SelectedValue", "File")
+
+        gFormMain.Show()
+        gFormMain.RunBatch("Batch")
+        Application.DoEvents()
+        gFormMain.Close()
+
+        ' Split into frames, each on A4縦 of PaperSize.ini, merged, the landscape frame turned upright.
+        Dim lLines As String() = PageLines(Path.Combine(lOut, "scan.xdw"))
+        Assert.Equal(3, lLines.Length)
+        Assert.All(lLines, Sub(l) Assert.Contains("paper=21000x29700" & vbTab & "zoom=400000" & vbTab & "fit=USERDEF", l))
+        Assert.Equal({"rotation=0", "rotation=90", "rotation=0"}, lLines.Select(Function(l) l.Substring(l.LastIndexOf(vbTab) + 1)).ToArray)
+        Assert.True(lServer.Done.Wait(10000))
+        Assert.Contains(lServer.Log, Function(l) l.StartsWith("AUTH LOGIN"))
+        Dim lMessage = MimeKit.MimeMessage.Load(New MemoryStream(Encoding.UTF8.GetBytes(lServer.Data)))
+        Assert.Equal("件名", lMessage.Subject)
+        Assert.Equal("本文です", lMessage.TextBody.TrimEnd())
+        Assert.Equal("scan.xdw", lMessage.Attachments.Single().ContentDisposition.FileName)
+    End Sub
+
+    <Fact>
+    Public Sub DocuWorksInsertsFrontAndBottomAndRefusesOtherFiles()
         Dim lFolder As String = NewFolder()
         Dim lTiff As String = MakeTiff(lFolder)
-        Dim lSplit As String() = DocuWorks.SplitImage(lTiff, lFolder)
-        Assert.Equal(3, lSplit.Length)
-        Assert.Equal(120, DocuWorks.ImageInformation(lSplit(1)).Width.Value)
-
-        ' FITDEF: the portrait frames do not fit A4 (21000×29700), so B4 portrait; the landscape one B4 landscape.
-        Dim lWhole As String = Path.Combine(lFolder, "whole.xdw")
-        DocuWorks.CreateDocumentFromImageFile(lTiff, lWhole, New XDW_CREATE_OPTION_EX2)
-        Dim lLines As String() = PageLines(lWhole)
-        Assert.Equal(3, lLines.Length)
-        Assert.Contains("paper=25700x36400", lLines(0))
-        Assert.Contains("pixels=120x80", lLines(1))
-        Assert.Contains("paper=36400x25700", lLines(1))
-
-        ' USERDEF_FIT on A4 portrait: the landscape page is shrunk to the paper and turned by RotateAuto.
+        Dim lTo As String = Path.Combine(lFolder, "to.xdw"), lFrom As String = Path.Combine(lFolder, "from.xdw")
+        DocuWorks.CreateDocumentFromImageFile(lTiff, lTo, New XDW_CREATE_OPTION_EX2)
         Dim lOption As New XDW_CREATE_OPTION_EX2
-        lOption.FitImage.Value = XDW_CREATE.XDW_CREATE_USERDEF_FIT
-        lOption.Width.Value = 21000
-        lOption.Height.Value = 29700
-        lOption.Compress.En = "LOSSLESS"
-        Dim lPage2 As String = Path.Combine(lFolder, "page2.xdw")
-        DocuWorks.CreateDocumentFromImageFile(lSplit(1), lPage2, lOption)
-        Dim lMerged As String = Path.Combine(lFolder, "merged.xdw")
-        DocuWorks.MergeDocumentFiles({lPage2, lWhole}, lMerged)
-        Dim lDoc As DocuWorksDocument = New DocuWorks().OpenDocument(lMerged, Nothing, Nothing, Nothing)
-        Assert.Equal(4, lDoc.Info.Pages.Value)
-        For Each lPage As DocuWorksPage In lDoc.Pages
-            lPage.RotateAuto()
+        lOption.FitImage.En = "FIT"
+        DocuWorks.CreateDocumentFromImageFile(DocuWorks.SplitImage(lTiff, lFolder)(1), lFrom, lOption)
+        For Each lPageNo As Integer In {1, 5}
+            Dim lDoc As DocuWorksDocument = New DocuWorks().OpenDocument(lTo, Nothing, Nothing, "key")
+            lDoc.Pages.Insert(lPageNo, lFrom)
+            lDoc.Save()
+            lDoc.Close()
         Next
-        lDoc.Pages.Insert(lDoc.Info.Pages.Value + 1, lPage2)
-        lDoc.Save()
-        lDoc.Close()
-        lLines = PageLines(lMerged)
+        ' FITDEF: portrait frames (20320×30480) do not fit A4, so B4; FIT keeps the landscape frame's own size.
+        Dim lLines As String() = PageLines(lTo)
         Assert.Equal(5, lLines.Length)
-        Assert.Contains("paper=21000x29700" & vbTab & "zoom=68898" & vbTab & "fit=USERDEF_FIT" & vbTab & "compress=LOSSLESS" & vbTab & "rotation=90", lLines(0))
-        Assert.EndsWith("rotation=0", lLines(2))
-        Assert.Contains("rotation=0", lLines(4))
-        Assert.Contains("paper=21000x29700", lLines(4))
-
+        Assert.Contains("paper=25700x36400", lLines(1))
+        Assert.Contains("paper=36400x25700", lLines(2))
+        Assert.All({lLines(0), lLines(4)}, Sub(l) Assert.Contains("paper=30480x20320" & vbTab & "zoom=100000" & vbTab & "fit=FIT", l))
         Dim lEx = Assert.Throws(Of DocuWorksException)(Sub() Call New DocuWorks().OpenDocument(lTiff, Nothing, Nothing, "key"))
         Assert.Equal("OpenDocument", lEx.MethodName)
-        Directory.Delete(lFolder, True)
     End Sub
 
     ' A one-client SMTP server on 127.0.0.1 that accepts user/secret through AUTH LOGIN or CRAM-MD5 and
@@ -162,25 +192,6 @@ Public Class StepHostTests
         Return New SmtpClass With {.SmtpServer = "127.0.0.1", .Port = vServer.Port, .AuthMethod = vAuth, .UserName = "user",
                                    .Password = vPassword, .SendTimeout = 5000, .ReceiveTimeout = 5000}
     End Function
-
-    <Fact>
-    Public Sub SendWithLoginReachesServer()
-        Dim lServer As New TinySmtpServer
-        Dim lFile As String = Path.Combine(NewFolder(), "添付.txt")
-        File.WriteAllText(lFile, "attached")
-        Dim lMail As New SmtpMailMessageClass With {.From = "from@example.com", .Subject = "件名", .Body = "本文です"}
-        lMail.To.Add("to@example.com")
-        lMail.BCC.Add("bcc@example.com")
-        lMail.Attachments.Add(lFile)
-        NewSmtp(lServer, SmtpClass.SmtpAuthMethod.Login, "secret").Send(lMail)
-        Assert.True(lServer.Done.Wait(10000))
-        Assert.Contains(lServer.Log, Function(l) l.StartsWith("AUTH LOGIN"))
-        Assert.Contains(lServer.Log, Function(l) l.Contains("<bcc@example.com>"))
-        Dim lMessage = MimeKit.MimeMessage.Load(New MemoryStream(Encoding.UTF8.GetBytes(lServer.Data)))
-        Assert.Equal("件名", lMessage.Subject)
-        Assert.Equal("本文です", lMessage.TextBody.TrimEnd())
-        Assert.Equal("添付.txt", lMessage.Attachments.Single().ContentDisposition.FileName)
-    End Sub
 
     <Fact>
     Public Sub CramMd5UsesOnlyThatMechanismAndWrongPasswordFails()

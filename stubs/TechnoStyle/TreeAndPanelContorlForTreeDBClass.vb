@@ -92,8 +92,12 @@ Namespace Global.TechnoStyle
             RaiseEvent eCustomSave(mCtrl, lThread, lTag, vForm.Controls)
         End Sub
 
-        ''' <summary>Removes the stored thread of the node at the path (GetFullPathOfKey form).</summary>
+        ''' <summary>
+        ''' Removes the stored thread of the node at the path (GetFullPathOfKey form). The shown panel,
+        ''' when it is of that node or one below, is then not saved on the next ChangePanel.
+        ''' </summary>
         Public Sub RemovePanel(ByVal vData As TreeDBClass, ByVal vPath As String)
+            If mShownNode IsNot Nothing AndAlso (GetFullPathOfKey(mShownNode) & "\").StartsWith(vPath.TrimEnd("\"c) & "\") Then mShownNode = Nothing
             If Not vData.ExistsOfPath(vPath) Then Return
             Dim lPos As Integer = vPath.TrimEnd("\"c).LastIndexOf("\"c)
             Dim lParent As TreeDBClass = If(lPos <= 0, vData, vData.ThreadOfPath(vPath.Substring(0, lPos)))
