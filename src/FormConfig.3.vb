@@ -21,10 +21,10 @@ Partial Public Class FormConfig
                     AddBatch()
                 Case "DeleteBatch", "DeleteProc"        'バッチ削除(確認済み)　,プロセス削除(確認済み)
                     ' The key path is taken while the node is still in the tree; after
-                    ' Nodes.Remove its Parent is Nothing and the path could not be built. The
+                    ' Remove its Parent is Nothing and the path could not be built. The
                     ' stored settings are removed first for the same reason.
                     mTreeCtrl.RemovePanel(mSetting, mTreeCtrl.GetFullPathOfKey(mContextMenu.TreeNode))
-                    TreeView1.Nodes.Remove(mContextMenu.TreeNode)
+                    mContextMenu.TreeNode.Remove()
                 Case "AddFileMove"
                     Dim lSendMailScheduleNodes As New ArrayList
                     Dim lNotifyNodes As New ArrayList
