@@ -14,34 +14,9 @@ Public Class MainWindowTests
         gFormMessage.Dispose()
     End Sub
 
-    ' A tree node as the settings window saves it: Text, Tag, ThreadType=Node and the Tag's value thread.
-    Private Shared Function Node(vParent As TreeDBClass, vKey As String, vTag As String, vText As String) As TreeDBClass
-        Dim lNode As TreeDBClass = vParent.CreateThread(vKey)
-        lNode.AddData(vText, "Text")
-        lNode.AddData(vTag, "Tag")
-        lNode.AddData("Node", "ThreadType")
-        lNode.CreateThread(vTag)
-        Return lNode
-    End Function
-
-    Private Shared Sub SetValue(vType As TreeDBClass, vControl As String, vName As String, vValue As String)
-        vType.CreateThread(vControl).AddData(vValue, vName)
-    End Sub
-
     ' \Home\BatchList\Batch with an interval of 10 seconds and no log files.
     Private Function AddBatch() As TreeDBClass
-        Dim lHome As TreeDBClass = Node(gConfig, "Home", "HomeType", "共通設定")
-        SetValue(lHome.Thread("HomeType"), "chkCommonEndQuestion", "Checked", "False")
-        Dim lType As TreeDBClass = Node(Node(lHome, "BatchList", "BatchListType", "バッチ設定"), "Batch", "BatchType", "バッチ1").Thread("BatchType")
-        For Each lName As String In {"chkWriteLogNoFile", "chkLoopFileSort", "chkLoopFileErrCatch", "rdoScheduleTime"}
-            SetValue(lType, lName, "Checked", "False")
-        Next
-        SetValue(lType, "cboBatchLog", "SelectedValue", "None")
-        SetValue(lType, "rdoScheduleInterval", "Checked", "True")
-        SetValue(lType, "txtIntervalHour", "Text", "00")
-        SetValue(lType, "txtIntervalMinute", "Text", "00")
-        SetValue(lType, "txtIntervalSecond", "Text", "10")
-        Return lType
+        Return SettingsBuilder.AddBatch("Batch", "バッチ1").Thread("BatchType")
     End Function
 
     <Fact>
@@ -68,10 +43,7 @@ Public Class MainWindowTests
         File.WriteAllText(Path.Combine(lIn, "sub", "b.xdw"), "b")
         File.WriteAllText(Path.Combine(lIn, "c.txt"), "c")
         Dim lType As TreeDBClass = AddBatch()
-        Dim lRow As TreeDBClass = lType.CreateThread("livWatchFolder").CreateThread("ListViewItem").CreateThread(lIn)
-        lRow.AddData(lIn, "Text")
-        lRow.CreateThread("SubItem").AddData("*.tif;*.xdw;", "File")
-        lRow.Thread("SubItem").AddData("する", "UnderFolder")
+        AddWatchFolder(lType, lIn, "*.tif;*.xdw;", "する")
         Dim lMove As TreeDBClass = Node(lType.Parent, "FileMove", "FileMoveType", "ファイル移動").Thread("FileMoveType")
         SetValue(lMove, "txtMoveCopyFolderTo", "Text", lOut)
         SetValue(lMove, "chkMoveCopyRename", "Checked", "False")

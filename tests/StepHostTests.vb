@@ -40,19 +40,6 @@ Public Class StepHostTests
         Return File.ReadAllLines(vXdw).Skip(1).ToArray
     End Function
 
-    ' A settings-tree node as the settings window saves it, with the values of its Tag thread.
-    Private Shared Function Node(vParent As TreeDBClass, vKey As String, vTag As String, vText As String, ParamArray vValues As String()) As TreeDBClass
-        Dim lNode As TreeDBClass = vParent.CreateThread(vKey)
-        lNode.AddData(vText, "Text")
-        lNode.AddData(vTag, "Tag")
-        lNode.AddData("Node", "ThreadType")
-        lNode.CreateThread(vTag)
-        For i As Integer = 0 To vValues.Length - 1 Step 3
-            lNode.Thread(vTag).CreateThread(vValues(i)).AddData(vValues(i + 2), vValues(i + 1))
-        Next
-        Return lNode
-    End Function
-
     <Fact>
     Public Sub BatchConvertsTiffToA4DocumentAndMailsItWithLogin()
         Dim lIn As String = NewFolder(), lOut As String = NewFolder()
@@ -64,13 +51,8 @@ Public Class StepHostTests
              "cboMailServerSecureType", "SelectedValue", "None", "chkMailServerSmtpAuth", "Checked", "True",
              "cboMailServerSmtpAuthMode", "SelectedValue", "Login", "txtMailServerSmtpAuthUser", "Text", "user",
              "txtMailServerSmtpAuthPassword", "Text", CryptRc4Class.CryptString("secret", AppMacroClass.SMTP_PASS))
-        Dim lBatch As TreeDBClass = Node(Node(lHome, "BatchList", "BatchListType", "バッチ設定"), "Batch", "BatchType", "バッチ1",
-             "chkWriteLogNoFile", "Checked", "False", "chkLoopFileSort", "Checked", "False", "chkLoopFileErrCatch", "Checked", "False",
-             "cboBatchLog", "SelectedValue", "None")
-        Dim lRow As TreeDBClass = lBatch.Thread("BatchType").CreateThread("livWatchFolder").CreateThread("ListViewItem").CreateThread(lIn)
-        lRow.AddData(lIn, "Text")
-        lRow.CreateThread("SubItem").AddData("*.tif;", "File")
-        lRow.Thread("SubItem").AddData("しない", "UnderFolder")
+        Dim lBatch As TreeDBClass = AddBatch("Batch", "バッチ1")
+        AddWatchFolder(lBatch.Thread("BatchType"), lIn, "*.tif;", "しない")
         Node(lBatch, "ConvertXdw", "ConvertXdwType", "DocuWorks文書変換1", "txtConvertXdwToFolder", "Text", lOut,
              "chkConvertXdwRename", "Checked", "False", "chkConvertXdwSizeFile", "Checked", "False", "chkConvertXdwAutoRotation", "Checked", "True",
              "cboConvertXdwSizePattern", "SelectedValue", "DefinitionSize", "cboConvertXdwSizeSelect", "SelectedValue", "A4",

@@ -15,7 +15,8 @@ Namespace Global.TechnoStyle
 
         ''' <summary>
         ''' Runs vAction on the thread of the control behind vTarget (a Control or a ToolStripItem), so a batch
-        ''' running on another thread can write to the window.
+        ''' running on another thread can write to the window; the run waits for it, so the window keeps up and
+        ''' stays usable (a cancel click is not queued behind the run's messages).
         ''' </summary>
         Protected Shared Sub OnUiThread(vTarget As Object, vAction As Action)
             Dim lControl As Control = Nothing
@@ -27,7 +28,7 @@ Namespace Global.TechnoStyle
                 lControl = DirectCast(vTarget, ToolStripItem).Owner
             End If
             If lControl IsNot Nothing AndAlso lControl.InvokeRequired Then
-                lControl.BeginInvoke(vAction)
+                lControl.Invoke(vAction)
             Else
                 vAction()
             End If
