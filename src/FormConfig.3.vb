@@ -277,6 +277,7 @@ Partial Public Class FormConfig
         txtSendMailBody.ContextMenuStrip = mMacroContextMenu.ContextMenuStrip
         txtSendMailCc.ContextMenuStrip = mMacroContextMenu.ContextMenuStrip
         txtSendMailBcc.ContextMenuStrip = mMacroContextMenu.ContextMenuStrip
+        ClearOwnMenuOfTextBox(Controls)
 
         With mMacroContextMenu
             .MenuItemClear()
@@ -289,6 +290,17 @@ Partial Public Class FormConfig
             'カスタムのテキストボックスのそれを作成
             .AddCustomMenuOfTextBox()
         End With
+    End Sub
+
+    ''' <summary>
+    ''' Mono gives each TextBox a ContextMenu of its own, which is shown instead of its
+    ''' ContextMenuStrip: it is dropped where the macro menu is set.
+    ''' </summary>
+    Private Sub ClearOwnMenuOfTextBox(ByVal vControls As Control.ControlCollection)
+        For Each lControl As Control In vControls
+            If lControl.ContextMenuStrip Is mMacroContextMenu.ContextMenuStrip Then lControl.ContextMenu = Nothing
+            ClearOwnMenuOfTextBox(lControl.Controls)
+        Next
     End Sub
 
     ''' <summary>

@@ -108,7 +108,7 @@ Public Class StepHostTests
 
     ' A one-client SMTP server on 127.0.0.1 that accepts user/secret through AUTH LOGIN or CRAM-MD5 and
     ' records each command line and the DATA.
-    Private Class TinySmtpServer
+    Friend Class TinySmtpServer
         Public ReadOnly Log As New List(Of String)
         Public Data As String = ""
         Public ReadOnly Port As Integer

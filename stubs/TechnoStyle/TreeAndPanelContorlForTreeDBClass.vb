@@ -62,7 +62,17 @@ Namespace Global.TechnoStyle
             If lShow IsNot Nothing Then
                 lShow.Visible = True
                 lShow.BringToFront()
+                RelayoutListViews(lShow)
             End If
+        End Sub
+
+        ' Under Mono a ListView whose columns were made again while its panel was hidden shows no
+        ' headers until it is laid out once more.
+        Private Shared Sub RelayoutListViews(ByVal vControl As Control)
+            For Each lChild As Control In vControl.Controls
+                If TypeOf lChild Is ListView Then CType(lChild, ListView).BeginUpdate() : CType(lChild, ListView).EndUpdate()
+                RelayoutListViews(lChild)
+            Next
         End Sub
 
         ''' <summary>
