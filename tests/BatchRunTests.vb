@@ -5,20 +5,7 @@ Imports TechnoStyle.DocuWorksAPI
 
 ' Batch steps, logs, log list, task options, all-users copy and cancel, run through the main window.
 Public Class BatchRunTests
-    Implements IDisposable
-    Private ReadOnly mDir As String = Path.Combine(Path.GetTempPath(), "BatchRunTests", Guid.NewGuid.ToString("N"))
-
-    Public Sub New()
-        Directory.CreateDirectory(mDir)
-        gConfig = New TreeDBClass(Path.Combine(mDir, "Proc.ini"))
-        gFormMessage = New FormMessage
-        gFormMain = New FormMain
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        gFormMain.Dispose()
-        gFormMessage.Dispose()
-    End Sub
+    Inherits MainWindowTestBase
 
     ' mDir\vName holding the files vFiles (each file's text is its name).
     Private Function Folder(vName As String, ParamArray vFiles As String()) As String

@@ -1,18 +1,5 @@
 Public Class MainWindowTests
-    Implements IDisposable
-    Private ReadOnly mDir As String = Path.Combine(Path.GetTempPath(), "MainWindowTests", Guid.NewGuid.ToString("N"))
-
-    Public Sub New()
-        Directory.CreateDirectory(mDir)
-        gConfig = New TreeDBClass(Path.Combine(mDir, "Proc.ini"))
-        gFormMessage = New FormMessage
-        gFormMain = New FormMain
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        gFormMain.Dispose()
-        gFormMessage.Dispose()
-    End Sub
+    Inherits MainWindowTestBase
 
     ' \Home\BatchList\Batch with an interval of 10 seconds and no log files.
     Private Function AddBatch() As TreeDBClass

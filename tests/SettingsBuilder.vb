@@ -41,3 +41,21 @@ Public Module SettingsBuilder
         Return Node(lHome.Thread("BatchList"), vKey, "BatchType", vText, lDefaults.Concat(vValues).ToArray)
     End Function
 End Module
+
+''' <summary>A settings file and main window of their own for each test, as ModuleMain makes them.</summary>
+Public MustInherit Class MainWindowTestBase
+    Implements IDisposable
+    Protected ReadOnly mDir As String = Path.Combine(Path.GetTempPath(), "eDocMonitor2Tests", Guid.NewGuid.ToString("N"))
+
+    Protected Sub New()
+        Directory.CreateDirectory(mDir)
+        gConfig = New TreeDBClass(Path.Combine(mDir, "Proc.ini"))
+        gFormMessage = New FormMessage
+        gFormMain = New FormMain
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        gFormMain.Dispose()
+        gFormMessage.Dispose()
+    End Sub
+End Class

@@ -6,18 +6,7 @@ Imports System.Threading.Tasks
 Imports TechnoStyle.DocuWorksAPI
 
 Public Class StepHostTests
-    Implements IDisposable
-
-    Public Sub New()
-        gConfig = New TreeDBClass(Path.Combine(NewFolder(), "Proc.ini"))
-        gFormMessage = New FormMessage
-        gFormMain = New FormMain
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        gFormMain.Dispose()
-        gFormMessage.Dispose()
-    End Sub
+    Inherits MainWindowTestBase
 
     Private Shared Function NewFolder() As String
         Dim lFolder As String = Path.Combine(Path.GetTempPath(), "StepHostTests", Guid.NewGuid.ToString("N"))
