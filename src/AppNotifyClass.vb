@@ -74,6 +74,8 @@ Public Class AppNotifyClass
         End If
 
         player = New SoundPlayer(waveFile)
+        ' Loaded here so that a missing or bad file is this step's error, not one of the thread that plays it.
+        player.Load()
         player.Play()
     End Sub
 

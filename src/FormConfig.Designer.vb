@@ -175,10 +175,10 @@ Partial Class FormConfig
         Me.lblCommonLogCyclicMax2 = New Label With {.Name = "lblCommonLogCyclicMax2", .Text = "行", .Location = New Point(296, 40), .AutoSize = True}
         Me.Label13 = New Label With {.Name = "Label13", .Text = "ログファイル", .Location = New Point(12, 72), .AutoSize = True}
         Me.txtCommonLogFile = New TextBox With {.Name = "txtCommonLogFile", .Bounds = New Rectangle(12, 90, 340, 19), .Anchor = aTLR}
-        Me.btnCommonRefLogFile = New Button With {.Name = "btnCommonRefLogFile", .Text = "参照...", .Bounds = New Rectangle(360, 88, 76, 23), .Anchor = aTR}
+        Me.btnCommonRefLogFile = New Button With {.Name = "btnCommonRefLogFile", .Text = "参照...", .Bounds = New Rectangle(360, 88, 76, 25), .Anchor = aTR}
         Me.Label14 = New Label With {.Name = "Label14", .Text = "エラーログファイル", .Location = New Point(12, 122), .AutoSize = True}
         Me.txtCommonErrLogFile = New TextBox With {.Name = "txtCommonErrLogFile", .Bounds = New Rectangle(12, 140, 340, 19), .Anchor = aTLR}
-        Me.btnCommonRefErrLogFile = New Button With {.Name = "btnCommonRefErrLogFile", .Text = "参照...", .Bounds = New Rectangle(360, 138, 76, 23), .Anchor = aTR}
+        Me.btnCommonRefErrLogFile = New Button With {.Name = "btnCommonRefErrLogFile", .Text = "参照...", .Bounds = New Rectangle(360, 138, 76, 25), .Anchor = aTR}
         Me.tabCommonLog.Controls.AddRange(New Control() {Me.rdoCommonLogAppend, Me.lblCommonLogAppendType, Me.cboCommonLogAppendType, Me.rdoCommonLogCyclic, Me.lblCommonLogCyclicMax, Me.txtCommonLogCyclicMax, Me.lblCommonLogCyclicMax2, Me.Label13, Me.txtCommonLogFile, Me.btnCommonRefLogFile, Me.Label14, Me.txtCommonErrLogFile, Me.btnCommonRefErrLogFile})
 
         'メールサーバー設定・バッチ設定
@@ -237,7 +237,7 @@ Partial Class FormConfig
         Me.splitWathcFolder.Panel1.Controls.Add(Me.livWatchFolder)
         Me.Label8 = New Label With {.Name = "Label8", .Text = "監視フォルダ", .Location = New Point(6, 9), .AutoSize = True}
         Me.txtWatchFolder = New TextBox With {.Name = "txtWatchFolder", .Bounds = New Rectangle(90, 6, 270, 19), .Anchor = aTLR}
-        Me.btnWatchFolderRef = New Button With {.Name = "btnWatchFolderRef", .Text = "参照...", .Bounds = New Rectangle(366, 4, 76, 23), .Anchor = aTR}
+        Me.btnWatchFolderRef = New Button With {.Name = "btnWatchFolderRef", .Text = "参照...", .Bounds = New Rectangle(366, 4, 76, 25), .Anchor = aTR}
         Me.Label1 = New Label With {.Name = "Label1", .Text = "ファイル名", .Location = New Point(6, 35), .AutoSize = True}
         Me.txtWatchFolderSearchFile = New TextBox With {.Name = "txtWatchFolderSearchFile", .Bounds = New Rectangle(90, 32, 270, 19), .Anchor = aTLR}
         Me.Label2 = New Label With {.Name = "Label2", .Text = "(; 区切り)", .Location = New Point(366, 35), .AutoSize = True, .Anchor = aTR}
@@ -264,15 +264,15 @@ Partial Class FormConfig
         Me.txtOutStartTime = New TextBox With {.Name = "txtOutStartTime", .Bounds = New Rectangle(10, 22, 50, 19)}
         Me.Label5 = New Label With {.Name = "Label5", .Text = "～", .Location = New Point(64, 25), .AutoSize = True}
         Me.txtOutEndTime = New TextBox With {.Name = "txtOutEndTime", .Bounds = New Rectangle(86, 22, 50, 19)}
-        Me.btnOutAdd = New Button With {.Name = "btnOutAdd", .Text = "追加", .Bounds = New Rectangle(146, 20, 70, 23)}
+        Me.btnOutAdd = New Button With {.Name = "btnOutAdd", .Text = "追加", .Bounds = New Rectangle(146, 20, 70, 25)}
         Me.lstOutInterval = New ListBox With {.Name = "lstOutInterval", .Bounds = New Rectangle(10, 50, 206, 146)}
-        Me.btnOutDel = New Button With {.Name = "btnOutDel", .Text = "削除", .Bounds = New Rectangle(224, 50, 70, 23)}
+        Me.btnOutDel = New Button With {.Name = "btnOutDel", .Text = "削除", .Bounds = New Rectangle(224, 50, 70, 25)}
         Me.GroupBox1.Controls.AddRange(New Control() {Me.txtOutStartTime, Me.Label5, Me.txtOutEndTime, Me.btnOutAdd, Me.lstOutInterval, Me.btnOutDel})
         Me.Label12 = New Label With {.Name = "Label12", .Text = "実行時刻(HH:MM)", .Location = New Point(12, 10), .AutoSize = True}
         Me.txtTime = New TextBox With {.Name = "txtTime", .Bounds = New Rectangle(124, 7, 60, 19)}
-        Me.btnTimeAdd = New Button With {.Name = "btnTimeAdd", .Text = "追加", .Bounds = New Rectangle(194, 5, 70, 23)}
+        Me.btnTimeAdd = New Button With {.Name = "btnTimeAdd", .Text = "追加", .Bounds = New Rectangle(194, 5, 70, 25)}
         Me.lstTime = New ListBox With {.Name = "lstTime", .Bounds = New Rectangle(12, 36, 172, 206)}
-        Me.btnTimeDel = New Button With {.Name = "btnTimeDel", .Text = "削除", .Bounds = New Rectangle(194, 36, 70, 23)}
+        Me.btnTimeDel = New Button With {.Name = "btnTimeDel", .Text = "削除", .Bounds = New Rectangle(194, 36, 70, 25)}
         Me.PanelTime.Controls.AddRange(New Control() {Me.Label12, Me.txtTime, Me.btnTimeAdd, Me.lstTime, Me.btnTimeDel})
 
         'ファイル処理
@@ -283,7 +283,7 @@ Partial Class FormConfig
         Me.Label10 = New Label With {.Name = "Label10", .Text = "並び順", .Location = New Point(26, 72), .AutoSize = True}
         Me.cboLoopFileSortOrder = New ComboBox With {.Name = "cboLoopFileSortOrder", .DropDownStyle = ComboBoxStyle.DropDownList, .Bounds = New Rectangle(130, 69, 160, 20)}
         Me.GroupBox2.Controls.AddRange(New Control() {Me.chkLoopFileSort, Me.Label9, Me.cboLoopFileSortTarget, Me.Label10, Me.cboLoopFileSortOrder})
-        Me.chkLoopFileErrCatch = New CheckBox With {.Name = "chkLoopFileErrCatch", .Text = "エラーが発生しても次のファイルの処理を続ける", .Location = New Point(12, 116), .AutoSize = True}
+        Me.chkLoopFileErrCatch = New CheckBox With {.Name = "chkLoopFileErrCatch", .Text = "エラーが発生したら残りのファイルを処理しない", .Location = New Point(12, 116), .AutoSize = True}
         Me.chkWriteLogNoFile = New CheckBox With {.Name = "chkWriteLogNoFile", .Text = "対象ファイルが無い時も開始・終了をログに出力する", .Location = New Point(12, 140), .AutoSize = True}
         Me.tabBatchMain.Controls.AddRange(New Control() {Me.GroupBox2, Me.chkLoopFileErrCatch, Me.chkWriteLogNoFile})
 
@@ -303,17 +303,17 @@ Partial Class FormConfig
         Me.lblBatchLogCyclicMax2 = New Label With {.Name = "lblBatchLogCyclicMax2", .Text = "行", .Location = New Point(296, 34), .AutoSize = True}
         Me.Label23 = New Label With {.Name = "Label23", .Text = "ログファイル", .Location = New Point(12, 66), .AutoSize = True}
         Me.txtBatchLogFile = New TextBox With {.Name = "txtBatchLogFile", .Bounds = New Rectangle(12, 84, 340, 19), .Anchor = aTLR}
-        Me.btnBatchRefLogFile = New Button With {.Name = "btnBatchRefLogFile", .Text = "参照...", .Bounds = New Rectangle(360, 82, 76, 23), .Anchor = aTR}
+        Me.btnBatchRefLogFile = New Button With {.Name = "btnBatchRefLogFile", .Text = "参照...", .Bounds = New Rectangle(360, 82, 76, 25), .Anchor = aTR}
         Me.Label22 = New Label With {.Name = "Label22", .Text = "エラーログファイル", .Location = New Point(12, 116), .AutoSize = True}
         Me.txtBatchErrLogFile = New TextBox With {.Name = "txtBatchErrLogFile", .Bounds = New Rectangle(12, 134, 340, 19), .Anchor = aTLR}
-        Me.btnBatchRefErrLogFile = New Button With {.Name = "btnBatchRefErrLogFile", .Text = "参照...", .Bounds = New Rectangle(360, 132, 76, 23), .Anchor = aTR}
+        Me.btnBatchRefErrLogFile = New Button With {.Name = "btnBatchRefErrLogFile", .Text = "参照...", .Bounds = New Rectangle(360, 132, 76, 25), .Anchor = aTR}
         Me.PanelBatchLogMain.Controls.AddRange(New Control() {Me.rdoBatchLogAppend, Me.lblBatchLogAppendType, Me.cboBatchLogAppendType, Me.rdoBatchLogCyclic, Me.lblBatchLogCyclicMax, Me.txtBatchLogCyclicMax, Me.lblBatchLogCyclicMax2, Me.Label23, Me.txtBatchLogFile, Me.btnBatchRefLogFile, Me.Label22, Me.txtBatchErrLogFile, Me.btnBatchRefErrLogFile})
 
         'ファイル移動・コピー
         Me.lblMoveCopyTitle = New Label With {.Name = "lblMoveCopyTitle", .Text = "ファイル移動", .Location = New Point(8, 8), .AutoSize = True}
         Me.lblMoveCopyFolderTo = New Label With {.Name = "lblMoveCopyFolderTo", .Text = "移動先フォルダ", .Location = New Point(8, 34), .AutoSize = True}
         Me.txtMoveCopyFolderTo = New TextBox With {.Name = "txtMoveCopyFolderTo", .Bounds = New Rectangle(8, 52, 360, 19), .Anchor = aTLR}
-        Me.btnMoveCopyRefFolderTo = New Button With {.Name = "btnMoveCopyRefFolderTo", .Text = "参照...", .Bounds = New Rectangle(374, 50, 76, 23), .Anchor = aTR}
+        Me.btnMoveCopyRefFolderTo = New Button With {.Name = "btnMoveCopyRefFolderTo", .Text = "参照...", .Bounds = New Rectangle(374, 50, 76, 25), .Anchor = aTR}
         Me.GroupBox12 = New GroupBox With {.Name = "GroupBox12", .Text = "ファイル名", .Bounds = New Rectangle(8, 82, 442, 74), .Anchor = aTLR}
         Me.chkMoveCopyRename = New CheckBox With {.Name = "chkMoveCopyRename", .Text = "ファイル名を変更する", .Location = New Point(10, 20), .AutoSize = True}
         Me.Label135 = New Label With {.Name = "Label135", .Text = "新しい名前", .Location = New Point(26, 46), .AutoSize = True}
@@ -327,7 +327,7 @@ Partial Class FormConfig
         Me.Label34 = New Label With {.Name = "Label34", .Text = "DocuWorks文書変換", .Location = New Point(8, 8), .AutoSize = True}
         Me.Label33 = New Label With {.Name = "Label33", .Text = "出力先フォルダ", .Location = New Point(8, 30), .AutoSize = True}
         Me.txtConvertXdwToFolder = New TextBox With {.Name = "txtConvertXdwToFolder", .Bounds = New Rectangle(8, 48, 360, 19), .Anchor = aTLR}
-        Me.btnConvertXdwRefToFolder = New Button With {.Name = "btnConvertXdwRefToFolder", .Text = "参照...", .Bounds = New Rectangle(374, 46, 76, 23), .Anchor = aTR}
+        Me.btnConvertXdwRefToFolder = New Button With {.Name = "btnConvertXdwRefToFolder", .Text = "参照...", .Bounds = New Rectangle(374, 46, 76, 25), .Anchor = aTR}
         Me.GroupBox3 = New GroupBox With {.Name = "GroupBox3", .Text = "ファイル名", .Bounds = New Rectangle(8, 74, 442, 70), .Anchor = aTLR}
         Me.chkConvertXdwRename = New CheckBox With {.Name = "chkConvertXdwRename", .Text = "ファイル名を変更する", .Location = New Point(10, 18), .AutoSize = True}
         Me.Label28 = New Label With {.Name = "Label28", .Text = "新しい名前", .Location = New Point(26, 44), .AutoSize = True}
@@ -415,7 +415,7 @@ Partial Class FormConfig
         Me.GroupBox10 = New GroupBox With {.Name = "GroupBox10", .Text = "サウンド", .Bounds = New Rectangle(8, 194, 442, 98), .Anchor = aTLR}
         Me.chkNotifySound = New CheckBox With {.Name = "chkNotifySound", .Text = "サウンドを鳴らす", .Location = New Point(10, 18), .AutoSize = True}
         Me.txtNotifySound = New TextBox With {.Name = "txtNotifySound", .Bounds = New Rectangle(26, 42, 320, 19), .Anchor = aTLR}
-        Me.btnNotifySoundRef = New Button With {.Name = "btnNotifySoundRef", .Text = "参照...", .Bounds = New Rectangle(354, 40, 76, 23), .Anchor = aTR}
+        Me.btnNotifySoundRef = New Button With {.Name = "btnNotifySoundRef", .Text = "参照...", .Bounds = New Rectangle(354, 40, 76, 25), .Anchor = aTR}
         Me.chkNotifySoundAll = New CheckBox With {.Name = "chkNotifySoundAll", .Text = "メッセージ画面の表示中は鳴らさない", .Location = New Point(26, 68), .AutoSize = True}
         Me.GroupBox10.Controls.AddRange(New Control() {Me.chkNotifySound, Me.txtNotifySound, Me.btnNotifySoundRef, Me.chkNotifySoundAll})
         Me.PanelNotify.Controls.AddRange(New Control() {Me.GroupBox4, Me.GroupBox7, Me.GroupBox10})

@@ -57,10 +57,10 @@ Public Class StepHostTests
         Application.DoEvents()
         gFormMain.Close()
 
-        ' Split into frames, each on A4縦 of PaperSize.ini, merged, the landscape frame turned upright.
+        ' Split into frames, each on A4縦 of PaperSize.ini zoomed by the first frame's height (29700 / 30480), merged, the landscape frame turned upright.
         Dim lLines As String() = PageLines(Path.Combine(lOut, "scan.xdw"))
         Assert.Equal(3, lLines.Length)
-        Assert.All(lLines, Sub(l) Assert.Contains("paper=21000x29700" & vbTab & "zoom=400000" & vbTab & "fit=USERDEF", l))
+        Assert.All(lLines, Sub(l) Assert.Contains("paper=21000x29700" & vbTab & "zoom=97441" & vbTab & "fit=USERDEF", l))
         Assert.Equal({"rotation=0", "rotation=90", "rotation=0"}, lLines.Select(Function(l) l.Substring(l.LastIndexOf(vbTab) + 1)).ToArray)
         Assert.True(lServer.Done.Wait(10000))
         Assert.Contains(lServer.Log, Function(l) l.StartsWith("AUTH LOGIN"))

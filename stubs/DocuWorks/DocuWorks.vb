@@ -13,11 +13,24 @@ Namespace Global.TechnoStyle
         Private Shared ReadOnly mPapers As Integer()() = {New Integer() {14800, 21000}, New Integer() {18200, 25700}, _
             New Integer() {21000, 29700}, New Integer() {25700, 36400}, New Integer() {29700, 42000}}
 
+        ''' <summary>Width and Height give the image's size in 1/100 mm from its pixels and the resolution set when they are read.</summary>
         Public Class ImageInfo
-            Public Width As New XdwValue
-            Public Height As New XdwValue
+            Friend PixelWidth As Integer
+            Friend PixelHeight As Integer
             Public HorizontalResolution As Single
             Public VerticalResolution As Single
+
+            Public ReadOnly Property Width As XdwValue
+                Get
+                    Return New XdwValue(Nothing, CInt(PixelWidth * 2540 / Dpi(HorizontalResolution)))
+                End Get
+            End Property
+
+            Public ReadOnly Property Height As XdwValue
+                Get
+                    Return New XdwValue(Nothing, CInt(PixelHeight * 2540 / Dpi(VerticalResolution)))
+                End Get
+            End Property
         End Class
 
         Public Shared ReadOnly Property IsInstalled As Boolean
@@ -36,10 +49,8 @@ Namespace Global.TechnoStyle
 
         Public Shared Function ImageInformation(ByVal vPath As String) As ImageInfo
             Using lImage As Image = OpenImage(vPath, "ImageInformation")
-                Dim lInfo As New ImageInfo With {.HorizontalResolution = lImage.HorizontalResolution, .VerticalResolution = lImage.VerticalResolution}
-                lInfo.Width.Value = lImage.Width
-                lInfo.Height.Value = lImage.Height
-                Return lInfo
+                Return New ImageInfo With {.HorizontalResolution = lImage.HorizontalResolution, .VerticalResolution = lImage.VerticalResolution, _
+                                           .PixelWidth = lImage.Width, .PixelHeight = lImage.Height}
             End Using
         End Function
 

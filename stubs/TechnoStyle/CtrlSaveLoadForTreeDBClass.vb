@@ -42,7 +42,8 @@ Namespace Global.TechnoStyle
             Dim lGroup As TreeDBClass = vData.CreateThread(vGroup)
             For Each lName As String In ControlNames(vGroup)
                 Dim lCtrl = FindControl(lName, vControls)
-                If lCtrl Is Nothing Then Continue For
+                ' A control not on the form (on a hidden tab page) keeps no value.
+                If lCtrl Is Nothing Then lGroup.RemoveData(lName) : Continue For
                 Dim t As TreeDBClass = lGroup.CreateThread(lName)
                 t.Clear()
                 t.AddData(lCtrl.GetType.Name, "Type")

@@ -41,7 +41,7 @@ Namespace Global.TechnoStyle
                 lTable.Controls.Add(lPanel, 0, 1)
                 lTable.SetColumnSpan(lPanel, 2)
                 For Each lResult In lResults
-                    Dim lButton As New Button With {.Text = lCaptions(lResult), .DialogResult = lResult}
+                    Dim lButton As New Button With {.Text = lCaptions(lResult), .DialogResult = lResult, .AutoSize = True}
                     lPanel.Controls.Add(lButton)
                     If lResult = DialogResult.Cancel OrElse lResults.Length = 1 Then lForm.CancelButton = lButton
                 Next

@@ -66,13 +66,21 @@ Namespace Global.TechnoStyle
             End If
         End Sub
 
-        ' Under Mono a ListView whose columns were made again while its panel was hidden shows no
-        ' headers until it is laid out once more.
+        ' Under Mono a ListView whose columns were made again while its panel or tab page was hidden
+        ' shows no headers until it is laid out once more: on showing the panel, and the tab page.
         Private Shared Sub RelayoutListViews(ByVal vControl As Control)
             For Each lChild As Control In vControl.Controls
                 If TypeOf lChild Is ListView Then CType(lChild, ListView).BeginUpdate() : CType(lChild, ListView).EndUpdate()
+                If TypeOf lChild Is TabControl Then
+                    RemoveHandler CType(lChild, TabControl).SelectedIndexChanged, AddressOf RelayoutSelectedTab
+                    AddHandler CType(lChild, TabControl).SelectedIndexChanged, AddressOf RelayoutSelectedTab
+                End If
                 RelayoutListViews(lChild)
             Next
+        End Sub
+
+        Private Shared Sub RelayoutSelectedTab(ByVal sender As Object, ByVal e As EventArgs)
+            If CType(sender, TabControl).SelectedTab IsNot Nothing Then RelayoutListViews(CType(sender, TabControl).SelectedTab)
         End Sub
 
         ''' <summary>
