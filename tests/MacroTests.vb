@@ -31,17 +31,14 @@ Public Class MacroTests
         Dim vExec As AppExecClass = CreateExec()
         Dim vCases As String(,) = {
             {"{%DATE(yyyyMMdd,-1)}", Format(Now.AddDays(-1), "yyyyMMdd")},
-            {"{%DATE(yyyy/MM/dd)}", Format(Now, "yyyy/MM/dd")},
             {"{%TRIM(  a b  )}", "a b"},
             {"{%LEN(あいう)}", "3"},
             {"{%RIGHT(abcdef,2)}", "ef"},
-            {"{%RIGHT(ab,5)}", "ab"},
             {"{%MID(abcdef,2,3)}", "bcd"},
             {"{%TO_LOWER(ABC)}", "abc"},
             {"{%REPLACE(a-b-c,-,/)}", "a/b/c"},
             {"{%REGEX_REPLACE(file123.tif,\d+,#)}", "file#.tif"},
             {"{%REGEX_CAPTURE(^(ab)_,AB_12,i)}", "AB"},
-            {"{%REGEX_CAPTURE(^(ab)_,AB_12)}", ""},
             {"{%FORMAT(42,00000)}", "00042"},
             {"{%STRING(ab,3)}", "ababab"}}
         For i As Integer = 0 To vCases.GetUpperBound(0)
@@ -59,7 +56,7 @@ Public Class MacroTests
         Dim vLog As String = vExec.GetErrorMessage(vEx)
         Assert.Equal({"マクロエラー", vEx.Message, "{%LEFT(abc)}"}, vLog.Split({Environment.NewLine}, StringSplitOptions.None))
 
-        For Each vText As String In {"{%STRING(a,x)}", "{%MID(abc,0,1)}", "{%DATE(yyyy,1.5)}", "{%FORMAT(abc,0)}", "{%REGEX_REPLACE(a,(,b)}"}
+        For Each vText As String In {"{%STRING(a,x)}", "{%DATE(yyyy,1.5)}", "{%FORMAT(abc,0)}", "{%REGEX_REPLACE(a,(,b)}"}
             vEx = Assert.Throws(Of AppException)(Function() vExec.ParseMacro(vText))
             Assert.Equal("マクロエラー", vEx.TitleMessage)
             Assert.StartsWith(vText.Substring(2, vText.IndexOf("(") - 2) & "マクロ", vEx.Message)

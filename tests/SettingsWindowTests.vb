@@ -231,6 +231,11 @@ Public Class SettingsWindowTests
         Menu(lBatch.Nodes("If"), "AddSendMail")
         Assert.Equal("DocuWorks文書変換1,DocuWorks文書変換2,正常の場合1,エラーの場合1,ファイルコピー1,メール送信(スケジュール毎)1,通知1", Texts(lBatch))
         Assert.Equal("メール送信(ファイル毎)1,ファイル移動1", Texts(lBatch.Nodes("If")))
+        ' Up is off on the first step, down on the last.
+        mForm.TreeView1.SelectedNode = lBatch.FirstNode
+        Assert.False(mForm.TreeView1.ContextMenuStrip.Items("UpProc").Enabled)
+        mForm.TreeView1.SelectedNode = lBatch.Nodes("If").LastNode
+        Assert.False(mForm.TreeView1.ContextMenuStrip.Items("DownProc").Enabled)
 
         Dim lCopy As TreeNode = lBatch.Nodes("FileCopy")
         mForm.TreeView1.SelectedNode = lCopy
@@ -243,6 +248,9 @@ Public Class SettingsWindowTests
         Assert.False(Rename(lCopy, "控え", "RenameProc"))
         Menu(lCopy, "UpProc")
         Menu(lBatch.Nodes("ConvertXdw1"), "DeleteProc")
+        ' Without its notify step the batch offers one again, added last.
+        Menu(lBatch.Nodes("Notify"), "DeleteProc")
+        Menu(lBatch, "AddNotify")
         mForm.ButtonOK.PerformClick()
 
         Assert.Equal({"既に使用されている名前です。"}, mErrors)

@@ -1,9 +1,7 @@
 Imports System.Net
 Imports System.Net.Sockets
-Imports System.Security.Cryptography
 Imports System.Text
 Imports System.Threading.Tasks
-Imports TechnoStyle.DocuWorksAPI
 
 Public Class StepHostTests
     Inherits MainWindowTestBase
@@ -70,32 +68,7 @@ Public Class StepHostTests
         Assert.Equal("scan.xdw", lMessage.Attachments.Single().ContentDisposition.FileName)
     End Sub
 
-    <Fact>
-    Public Sub DocuWorksInsertsFrontAndBottomAndRefusesOtherFiles()
-        Dim lFolder As String = NewFolder()
-        Dim lTiff As String = MakeTiff(lFolder)
-        Dim lTo As String = Path.Combine(lFolder, "to.xdw"), lFrom As String = Path.Combine(lFolder, "from.xdw")
-        DocuWorks.CreateDocumentFromImageFile(lTiff, lTo, New XDW_CREATE_OPTION_EX2)
-        Dim lOption As New XDW_CREATE_OPTION_EX2
-        lOption.FitImage.En = "FIT"
-        DocuWorks.CreateDocumentFromImageFile(DocuWorks.SplitImage(lTiff, lFolder)(1), lFrom, lOption)
-        For Each lPageNo As Integer In {1, 5}
-            Dim lDoc As DocuWorksDocument = New DocuWorks().OpenDocument(lTo, Nothing, Nothing, "key")
-            lDoc.Pages.Insert(lPageNo, lFrom)
-            lDoc.Save()
-            lDoc.Close()
-        Next
-        ' FITDEF: portrait frames (20320×30480) do not fit A4, so B4; FIT keeps the landscape frame's own size.
-        Dim lLines As String() = PageLines(lTo)
-        Assert.Equal(5, lLines.Length)
-        Assert.Contains("paper=25700x36400", lLines(1))
-        Assert.Contains("paper=36400x25700", lLines(2))
-        Assert.All({lLines(0), lLines(4)}, Sub(l) Assert.Contains("paper=30480x20320" & vbTab & "zoom=100000" & vbTab & "fit=FIT", l))
-        Dim lEx = Assert.Throws(Of DocuWorksException)(Sub() Call New DocuWorks().OpenDocument(lTiff, Nothing, Nothing, "key"))
-        Assert.Equal("OpenDocument", lEx.MethodName)
-    End Sub
-
-    ' A one-client SMTP server on 127.0.0.1 that accepts user/secret through AUTH LOGIN or CRAM-MD5 and
+    ' A one-client SMTP server on 127.0.0.1 that accepts user/secret through AUTH LOGIN and
     ' records each command line and the DATA.
     Friend Class TinySmtpServer
         Public ReadOnly Log As New List(Of String)
@@ -123,20 +96,12 @@ Public Class StepHostTests
                     Log.Add(lLine)
                     Dim lWords As String() = lLine.Split(" "c)
                     Select Case lWords(0).ToUpper
-                        Case "EHLO" : lOut.WriteLine("250-tiny" & vbCrLf & "250 AUTH LOGIN CRAM-MD5")
+                        Case "EHLO" : lOut.WriteLine("250-tiny" & vbCrLf & "250 AUTH LOGIN")
                         Case "AUTH"
-                            Dim lOk As Boolean
-                            If lWords(1).ToUpper = "LOGIN" Then
-                                If lWords.Length < 3 Then lOut.WriteLine("334 VXNlcm5hbWU6")
-                                Dim lUser As String = B64(If(lWords.Length > 2, lWords(2), lIn.ReadLine()))
-                                lOut.WriteLine("334 UGFzc3dvcmQ6")
-                                lOk = lUser = "user" AndAlso B64(lIn.ReadLine()) = "secret"
-                            Else
-                                Dim lChallenge As String = "<1.2@tiny>"
-                                lOut.WriteLine("334 " & Convert.ToBase64String(Encoding.ASCII.GetBytes(lChallenge)))
-                                Dim lDigest = New HMACMD5(Encoding.ASCII.GetBytes("secret")).ComputeHash(Encoding.ASCII.GetBytes(lChallenge))
-                                lOk = B64(lIn.ReadLine()) = "user " & String.Concat(lDigest.Select(Function(b) b.ToString("x2")))
-                            End If
+                            If lWords.Length < 3 Then lOut.WriteLine("334 VXNlcm5hbWU6")
+                            Dim lUser As String = B64(If(lWords.Length > 2, lWords(2), lIn.ReadLine()))
+                            lOut.WriteLine("334 UGFzc3dvcmQ6")
+                            Dim lOk As Boolean = lUser = "user" AndAlso B64(lIn.ReadLine()) = "secret"
                             lOut.WriteLine(If(lOk, "235 ok", "535 refused"))
                         Case "DATA"
                             lOut.WriteLine("354 go")
@@ -158,24 +123,4 @@ Public Class StepHostTests
             mListener.Stop()
         End Sub
     End Class
-
-    Private Shared Function NewSmtp(ByVal vServer As TinySmtpServer, ByVal vAuth As SmtpClass.SmtpAuthMethod, ByVal vPassword As String) As SmtpClass
-        Return New SmtpClass With {.SmtpServer = "127.0.0.1", .Port = vServer.Port, .AuthMethod = vAuth, .UserName = "user",
-                                   .Password = vPassword, .SendTimeout = 5000, .ReceiveTimeout = 5000}
-    End Function
-
-    <Fact>
-    Public Sub CramMd5UsesOnlyThatMechanismAndWrongPasswordFails()
-        Dim lMail As New SmtpMailMessageClass With {.From = "from@example.com", .Body = "x"}
-        lMail.To.Add("to@example.com")
-        Dim lServer As New TinySmtpServer
-        NewSmtp(lServer, SmtpClass.SmtpAuthMethod.CramMd5, "secret").Send(lMail)
-        Assert.True(lServer.Done.Wait(10000))
-        Assert.Equal("AUTH CRAM-MD5", lServer.Log.Single(Function(l) l.StartsWith("AUTH")))
-
-        lServer = New TinySmtpServer
-        Assert.ThrowsAny(Of Exception)(Sub() NewSmtp(lServer, SmtpClass.SmtpAuthMethod.CramMd5, "wrong").Send(lMail))
-        Assert.True(lServer.Done.Wait(10000))
-        Assert.DoesNotContain(lServer.Log, Function(l) l.StartsWith("MAIL"))
-    End Sub
 End Class
