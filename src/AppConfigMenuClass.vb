@@ -6,12 +6,10 @@ Public Class AppConfigMenuClass
     Inherits BaseContextMenuClass
 
     Private mTreeNode As TreeNode
-    Private mTreeCtrl As TreeAndPanelContorlForTreeDBClass
 
     Public Sub New(ByVal vForm As Form, ByVal vTreeNode As TreeNode, ByVal vTreeCtrl As TreeAndPanelContorlForTreeDBClass)
         MyBase.New(vForm)
         mTreeNode = vTreeNode
-        mTreeCtrl = vTreeCtrl
     End Sub
 
     Public ReadOnly Property TreeNode As TreeNode

@@ -8,23 +8,15 @@ Namespace Global.TechnoStyle
                                     vDefaultButton As MessageBoxDefaultButton) As DialogResult
             Dim lResults As DialogResult()
             Select Case vButtons
-                Case MessageBoxButtons.OKCancel : lResults = {DialogResult.OK, DialogResult.Cancel}
-                Case MessageBoxButtons.AbortRetryIgnore : lResults = {DialogResult.Abort, DialogResult.Retry, DialogResult.Ignore}
-                Case MessageBoxButtons.YesNoCancel : lResults = {DialogResult.Yes, DialogResult.No, DialogResult.Cancel}
                 Case MessageBoxButtons.YesNo : lResults = {DialogResult.Yes, DialogResult.No}
-                Case MessageBoxButtons.RetryCancel : lResults = {DialogResult.Retry, DialogResult.Cancel}
                 Case Else : lResults = {DialogResult.OK}
             End Select
             Dim lCaptions As New Dictionary(Of DialogResult, String) From {
-                {DialogResult.OK, "OK"}, {DialogResult.Cancel, "キャンセル"}, {DialogResult.Abort, "中止(&A)"},
-                {DialogResult.Retry, "再試行(&R)"}, {DialogResult.Ignore, "無視(&I)"}, {DialogResult.Yes, "はい(&Y)"},
-                {DialogResult.No, "いいえ(&N)"}}
+                {DialogResult.OK, "OK"}, {DialogResult.Yes, "はい(&Y)"}, {DialogResult.No, "いいえ(&N)"}}
             Dim lIcon As Icon = Nothing
             Select Case vIcon
                 Case MessageBoxIcon.Error : lIcon = SystemIcons.Error
                 Case MessageBoxIcon.Question : lIcon = SystemIcons.Question
-                Case MessageBoxIcon.Warning : lIcon = SystemIcons.Warning
-                Case MessageBoxIcon.Information : lIcon = SystemIcons.Information
             End Select
 
             Using lForm As New Form With {.Text = vCaption, .FormBorderStyle = FormBorderStyle.FixedDialog,

@@ -29,12 +29,10 @@ Namespace Global.TechnoStyle
     Public Class ListViewMessage
         Inherits MessageObject
         Public Enum eListSequence
-            Head
             Tail
         End Enum
         Private ReadOnly mListView As ListView
         Private ReadOnly mNameOfTime As String
-        Private ReadOnly mSequence As eListSequence
         Private ReadOnly mSubItems As New Dictionary(Of String, String)
 
         ''' <summary>Column (by Name) that receives the message text; "" is the first column.</summary>
@@ -48,7 +46,6 @@ Namespace Global.TechnoStyle
         Public Sub New(vListView As ListView, vNameOfTime As String, vSequence As eListSequence, vMaxCount As Integer)
             mListView = vListView
             mNameOfTime = vNameOfTime
-            mSequence = vSequence
             MaxCount = vMaxCount
         End Sub
 
@@ -75,9 +72,9 @@ Namespace Global.TechnoStyle
                     For i As Integer = 1 To .Columns.Count - 1
                         lItem.SubItems.Add(New ListViewItem.ListViewSubItem(lItem, "") With {.Name = mListView.Columns(i).Name})
                     Next
-                    If mSequence = eListSequence.Head Then .Items.Insert(0, lItem) Else .Items.Add(lItem)
+                    .Items.Add(lItem)
                     Do While MaxCount > 0 AndAlso .Items.Count > MaxCount
-                        .Items.RemoveAt(If(mSequence = eListSequence.Head, .Items.Count - 1, 0))
+                        .Items.RemoveAt(0)
                     Loop
                 End If
                 For Each lValue In vValues

@@ -21,7 +21,6 @@ Namespace Global.TechnoStyle
         End Enum
         Private Const NULL_STRING As String = "SqlBlockClassNullString"
         Private mModule As SqlModuleSQLite
-        Private mSqlite As SQLiteClass
         Private mTables As New List(Of String)
         Private mItems As New List(Of String)
         Private mValues As New List(Of String)
@@ -31,7 +30,6 @@ Namespace Global.TechnoStyle
 
         Public Sub New(ByVal vModule As SqlModuleSQLite, Optional ByVal vSqlite As SQLiteClass = Nothing)
             mModule = vModule
-            mSqlite = vSqlite
         End Sub
         Public Sub AddTable(ByVal vTable As String)
             mTables.Add(vTable)

@@ -250,23 +250,17 @@ Namespace Global.TechnoStyle
         End Sub
 
         ''' <summary>
-        ''' Swaps two sibling nodes. The one not selected is taken out and put back, so the selection
-        ''' (and the panel shown) stays.
+        ''' Swaps two neighbouring sibling nodes. The one not selected is taken out and put back, so
+        ''' the selection (and the panel shown) stays.
         ''' </summary>
         Public Sub MoveNode(ByVal vNode1 As TreeNode, ByVal vNode2 As TreeNode)
             Dim lNodes As TreeNodeCollection = GetNodes(vNode1)
             Dim lMove As TreeNode = If(vNode2 Is mTreeView.SelectedNode, vNode1, vNode2)
             Dim lStay As TreeNode = If(lMove Is vNode1, vNode2, vNode1)
-            Dim lMoveIndex As Integer = lMove.Index
             Dim lStayIndex As Integer = lStay.Index
             Dim lExpanded As Boolean = lMove.IsExpanded
             lNodes.Remove(lMove)
             lNodes.Insert(lStayIndex, lMove)
-            If Math.Abs(lMoveIndex - lStayIndex) > 1 Then
-                ' not neighbours: the one left in place goes where the other was
-                lNodes.Remove(lStay)
-                lNodes.Insert(lMoveIndex, lStay)
-            End If
             If lExpanded Then lMove.Expand()
         End Sub
 #End Region

@@ -18,18 +18,14 @@ Namespace Global.TechnoStyle
 
 #Region "保存"
         ''' <summary>
-        ''' Writes the nodes below vParentNode (Nothing = the whole tree) into TreeData in tree order:
+        ''' Writes the whole tree into TreeData in tree order (callers pass no parent node):
         ''' one thread per node keyed by its Name with Text, Tag, ImageKey, Expanded and ThreadType=Node.
         ''' The other threads of a node (its panel values) stay; node threads no longer in the tree go.
         ''' The selected node's key path is kept as SelectedNode.
         ''' </summary>
         Public Sub Save(Optional ByVal vParentNode As TreeNode = Nothing)
-            If vParentNode Is Nothing Then
-                SaveNodes(mTreeView.Nodes, TreeData)
-                If mTreeView.SelectedNode IsNot Nothing Then TreeData.AddData(GetPathOfNode(mTreeView.SelectedNode), "SelectedNode")
-            Else
-                SaveNodes(vParentNode.Nodes, TreeData)
-            End If
+            SaveNodes(mTreeView.Nodes, TreeData)
+            If mTreeView.SelectedNode IsNot Nothing Then TreeData.AddData(GetPathOfNode(mTreeView.SelectedNode), "SelectedNode")
         End Sub
 
         Private Sub SaveNodes(ByVal vNodes As TreeNodeCollection, ByVal vData As TreeDBClass)
@@ -81,13 +77,13 @@ Namespace Global.TechnoStyle
 
 #Region "読込"
         ''' <summary>
-        ''' Adds TreeNodes for the node threads of TreeData (or of its thread at vPath) under
-        ''' vParentNode (Nothing = the root). When that thread is itself a node, it is added with its
+        ''' Adds TreeNodes for the node threads of TreeData under vParentNode (Nothing = the root);
+        ''' callers pass no vPath. When TreeData is itself a node, it is added with its
         ''' children at its place among its stored siblings. vExpandAll expands every node added;
         ''' else each keeps its saved Expanded state.
         ''' </summary>
         Public Sub Load(ByVal vParentNode As TreeNode, ByVal vMode As eCreateMode, Optional ByVal vExpandAll As Boolean = False, Optional ByVal vPath As String = "")
-            Dim lData As TreeDBClass = If(vPath = "", TreeData, TreeData.ThreadOfPath(vPath))
+            Dim lData As TreeDBClass = TreeData
             Dim lNodes As TreeNodeCollection = If(vParentNode Is Nothing, mTreeView.Nodes, vParentNode.Nodes)
             If IsNodeThread(lData) Then
                 LoadNode(lNodes, NodeKeys(lData.Parent).IndexOf(lData.Name), lData, vExpandAll)
@@ -114,13 +110,11 @@ Namespace Global.TechnoStyle
         End Sub
 
         ''' <summary>
-        ''' Selects the node saved as selected in the thread at vPath ("\" = TreeData), else the node
-        ''' at vDefaultPath, else the first node.
+        ''' Selects the node saved as selected in TreeData, else the first node (callers pass "\" and
+        ''' no default path).
         ''' </summary>
         Public Sub LoadSelectedNode(Optional ByVal vPath As String = "\", Optional ByVal vDefaultPath As String = "")
-            Dim lData As TreeDBClass = If(vPath.Trim("\"c) = "", TreeData, TreeData.ThreadOfPath(vPath))
-            Dim lNode As TreeNode = FindNode(lData.DataValue("SelectedNode"))
-            If lNode Is Nothing Then lNode = FindNode(vDefaultPath)
+            Dim lNode As TreeNode = FindNode(TreeData.DataValue("SelectedNode"))
             If lNode Is Nothing AndAlso mTreeView.Nodes.Count > 0 Then lNode = mTreeView.Nodes(0)
             If lNode IsNot Nothing Then mTreeView.SelectedNode = lNode
         End Sub
