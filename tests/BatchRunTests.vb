@@ -157,6 +157,9 @@ Public Class BatchRunTests
         Assert.DoesNotContain(lMessages, Function(m) m.Contains("通知処理でエラー"))
         PumpUntil(Function() Not gFormMessage.Visible)
         Assert.False(gFormMessage.Visible)
+        ' A sound file that is not there is the step's error, not the program's end.
+        SetValue(gConfig.ThreadOfPath("\Home\BatchList\Batch\Notify\NotifyType"), "txtNotifySound", "Text", lSound & ".none")
+        Assert.Contains(Run(), Function(m) m.Contains("通知処理でエラー"))
     End Sub
 
     <Fact>

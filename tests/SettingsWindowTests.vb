@@ -88,11 +88,17 @@ Public Class SettingsWindowTests
         Open()
         mForm.chkCommonTimerStart.Checked = True
         mForm.cboCommonLogMaxLine.SelectedValue = "1000"
+        mForm.txtCommonLogFile.Text = "common.log"
+        mForm.TreeView1.SelectedNode = Node("\Home\BatchList")
+        Assert.Equal("common.log", Value("\Home\HomeType\txtCommonLogFile", "Text"))
+        mForm.TreeView1.SelectedNode = Node("\Home")
         mForm.chkCommonWriteLog.Checked = False
         mForm.Size = New Size(800, 600)
         mForm.SplitContainer1.SplitterDistance = 220
         mForm.ButtonOK.PerformClick()
         Assert.Equal("True", Value("\Home\HomeType\chkCommonTimerStart", "Checked"))
+        ' The hidden log tab's settings are dropped, so no common log is written.
+        Assert.False(gConfig.ExistsOfPath("\Home\HomeType\txtCommonLogFile\"))
 
         Open()
         Assert.Equal(New Size(800, 600), mForm.Size)

@@ -35,7 +35,7 @@ Namespace Global.TechnoStyle
                 For Each lResult In lResults
                     Dim lButton As New Button With {.Text = lCaptions(lResult), .DialogResult = lResult, .AutoSize = True}
                     lPanel.Controls.Add(lButton)
-                    If lResult = DialogResult.Cancel OrElse lResults.Length = 1 Then lForm.CancelButton = lButton
+                    If lResults.Length = 1 Then lForm.CancelButton = lButton
                 Next
                 lForm.Controls.Add(lTable)
                 ' Without a Cancel button the box cannot be closed but by a button, as a message box.
