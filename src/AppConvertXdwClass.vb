@@ -96,8 +96,8 @@ Public Class AppConvertXdwClass
 
             wMovePathFileName = Path.Combine(wDestinationPathFileName, wXdwFileName)
             '拡張子がTIFFの場合は、分割して再結合
-            If wImagePageSize = "NearSize" _
-                    Or wImagePageSize = "DefinitionSize" AndAlso wWkString = ".TIF" Or wWkString = ".TIFF" Then
+            If (wImagePageSize = "NearSize" _
+                    Or wImagePageSize = "DefinitionSize") AndAlso (wWkString = ".TIF" Or wWkString = ".TIFF") Then
                 Dim wListFiles As New List(Of String)
                 wProcessName = "DocuWorks文書変換 Tiffファイル分割"
                 ' Each page is split into its own image, converted with the same options, and then
@@ -357,13 +357,16 @@ Public Class AppConvertXdwClass
     End Sub
 
     Private Sub RotatePageAuto(ByVal aXdwFileNanme As String)
-        ' Rotates every page, then saves over the same file and closes it.
+        ' Rotates every page, then saves over the same file; the document is closed even when that fails.
         Dim wDwDoc As DocuWorksDocument = New DocuWorks().OpenDocument(aXdwFileNanme, Nothing, Nothing, Nothing)
-        For Each wDoc As DocuWorksPage In wDwDoc.Pages
-            wDoc.RotateAuto()
-        Next
-        wDwDoc.Save()
-        wDwDoc.Close()
+        Try
+            For Each wDoc As DocuWorksPage In wDwDoc.Pages
+                wDoc.RotateAuto()
+            Next
+            wDwDoc.Save()
+        Finally
+            wDwDoc.Close()
+        End Try
         wDwDoc = Nothing
         mMsg.MessageOut("DocuWork文書変換 自動正立しました。", "正常", "")
     End Sub

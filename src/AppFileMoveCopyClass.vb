@@ -165,10 +165,13 @@ Public Class AppFileMoveCopyClass
         Dim lToXdwDoc As DocuWorksDocument = lDwApp.OpenDocument(toPath, Nothing, Nothing, lPassword)
         ' Pages are numbered from 1, so appending uses page count + 1; a 3-page target receives
         ' the inserted pages from page 4.
-        If overlapType = "XdwInsertBottom" Then lInsertPageNo = lToXdwDoc.Info.Pages.Value + 1 'XDW文書の最後に挿入
-        lToXdwDoc.Pages.Insert(lInsertPageNo, fromPath)
-        lToXdwDoc.Save()
-        lToXdwDoc.Close()
+        Try
+            If overlapType = "XdwInsertBottom" Then lInsertPageNo = lToXdwDoc.Info.Pages.Value + 1 'XDW文書の最後に挿入
+            lToXdwDoc.Pages.Insert(lInsertPageNo, fromPath)
+            lToXdwDoc.Save()
+        Finally
+            lToXdwDoc.Close()
+        End Try
         lToXdwDoc = Nothing
 
         mMsg.MessageOut("ファイル" & mTypeJp & "(" & mTypeJp & "先のファイル """ & toPath & """ に束ねました。", "正常")

@@ -133,6 +133,7 @@ Public Class AppLoopFileClass
                             mMsg.CountUp("プログレスバー" & CStr(.Peek), 1)
                         End With
                         vLoopCount += 1
+                        gFormMain.ChangeNotifyIconCall(FormMain.enumStatusIconType.ok)
 
                     Catch ex As Exception
                         '------------------------------------------------------------------------
@@ -151,18 +152,16 @@ Public Class AppLoopFileClass
                         vLoopCount += 1
                     End Try
 
-                    gFormMain.ChangeNotifyIconCall(FormMain.enumStatusIconType.ok)
-
                 Loop
             Finally
-                ' Finally closes the reader even when an exception leaves the loop.
+                ' Finally closes the reader and gives the progress bar number back even when a
+                ' cancel or an exception leaves the loop.
                 .Close()
+                If mMsg.ProgressBarStack.Count > 0 Then
+                    mMsg.ProgressBarStack.Pop()
+                End If
             End Try
         End With
-
-        If mMsg.ProgressBarStack.Count > 0 Then
-            mMsg.ProgressBarStack.Pop()
-        End If
     End Sub
 
     ''' <summary>

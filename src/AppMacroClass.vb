@@ -566,8 +566,8 @@ Public Class AppMacroClass
                     End If
                 End If
 
-                ' Attachments are read only when exactly eight arguments are given.
-                If vArray.Count = 8 Then
+                ' Attachments are read when eight or nine arguments are given.
+                If vArray.Count >= 8 Then
                     Dim vAttachUserDataTo As String = vArray(7).ToString
                     If userData.Exists(vAttachUserDataTo) Then
                         With userData.Thread(vAttachUserDataTo)

@@ -375,6 +375,7 @@ Partial Public Class FormConfig
 
         Try
             'まず選択中のノードを移動
+            If TreeView1.GetNodeAt(e.X, e.Y) Is Nothing Then Exit Sub
             TreeView1.SelectedNode = TreeView1.GetNodeAt(e.X, e.Y)
             If e.Button = Windows.Forms.MouseButtons.Right Then
                 'コンテクストメニューを作成

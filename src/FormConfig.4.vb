@@ -605,8 +605,9 @@ Partial Public Class FormConfig
             .DataSource = lSendMailTargetArr
             .DisplayMember = "Value"
             .ValueMember = "Key"
-            ' The converted file is the default target when this node has any conversion setting.
-            If lConvertSettings.Count = 0 Then
+            ' The converted file is the default target when this node has any conversion setting,
+            ' and the only one a scheduled send offers.
+            If lConvertSettings.Count = 0 AndAlso aScheduleSend = False Then
                 .SelectedValue = "TargetFile"
             Else
                 .SelectedValue = "XdwFile"

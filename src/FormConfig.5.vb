@@ -355,7 +355,7 @@ Partial Public Class FormConfig
         dialog.InitialDirectory = aInitialDirectory
         '[ファイルの種類]に表示される選択肢を指定する
         '指定しないとすべてのファイルが表示される
-        dialog.Filter = "WAVファイル(*.wav;)|*.wav;|すべてのファイル(*.*)|*.*"
+        dialog.Filter = aFilter
         '[ファイルの種類]ではじめに選択されるものを指定する
         dialog.FilterIndex = 1
         'タイトルを設定する

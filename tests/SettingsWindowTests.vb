@@ -77,6 +77,9 @@ Public Class SettingsWindowTests
         Assert.Equal("共通設定", mForm.TreeView1.Nodes.Cast(Of TreeNode).Single.Text)
         Assert.Equal("メールサーバー設定,バッチ設定", Texts(Node("\Home")))
         Assert.True(Node("\Home").IsSelected AndAlso mForm.PanelHome.Visible)
+        ' A right click below the last node keeps the selection and shows no error.
+        GetType(FormConfig).GetMethod("TreeView1_MouseClick", Hidden).Invoke(mForm, {mForm.TreeView1, New MouseEventArgs(MouseButtons.Right, 1, 5, mForm.TreeView1.Height - 5, 0)})
+        Assert.True(Node("\Home").IsSelected)
         Assert.Equal("500", mForm.cboCommonLogMaxLine.SelectedValue)
         mForm.ButtonOK.PerformClick()
         Assert.Equal("MailServerList,BatchList", Keys("\Home"))

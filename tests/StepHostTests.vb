@@ -68,6 +68,24 @@ Public Class StepHostTests
         Assert.Equal("scan.xdw", lMessage.Attachments.Single().ContentDisposition.FileName)
     End Sub
 
+    <Fact>
+    Public Sub FitSizeConvertsATiffWholeWithoutSplittingIt()
+        Dim lIn As String = NewFolder(), lOut As String = NewFolder()
+        File.Move(MakeTiff(lIn), Path.Combine(lIn, "scan.tiff"))
+        Dim lBatch As TreeDBClass = AddBatch("Batch", "バッチ1")
+        AddWatchFolder(lBatch.Thread("BatchType"), lIn, "*.tiff;", "しない")
+        Node(lBatch, "ConvertXdw", "ConvertXdwType", "DocuWorks文書変換1", "txtConvertXdwToFolder", "Text", lOut,
+             "chkConvertXdwRename", "Checked", "False", "chkConvertXdwSizeFile", "Checked", "False", "chkConvertXdwAutoRotation", "Checked", "False",
+             "cboConvertXdwSizePattern", "SelectedValue", "FITDEF", "cboConvertXdwCompress", "SelectedValue", "NORMAL", "cboConvertXdwOverlap", "SelectedValue", "AddSeqNo")
+
+        gFormMain.Show()
+        gFormMain.RunBatch("Batch")
+        Application.DoEvents()
+        gFormMain.Close()
+
+        Assert.Equal({"frame=0", "frame=1", "frame=2"}, PageLines(Path.Combine(lOut, "scan.xdw")).Select(Function(l) l.Split(vbTab)(2)).ToArray)
+    End Sub
+
     ' A one-client SMTP server on 127.0.0.1 that accepts user/secret through AUTH LOGIN and
     ' records each command line and the DATA.
     Friend Class TinySmtpServer
