@@ -46,7 +46,7 @@ Public MustInherit Class AppBaseFunctionClass
     End Property
 
 
-    Public ReadOnly Property Parrent() As Object
+    Public ReadOnly Property Parent() As Object
         Get
             Return mParent
         End Get
@@ -69,7 +69,7 @@ Public MustInherit Class AppBaseFunctionClass
                 path = DirectCast(Parent, AppLoopFileClass).Current.GetPathOfKey
                 Exit Do
             End If
-            Parent = DirectCast(Parent, AppBaseFunctionClass).Parrent
+            Parent = DirectCast(Parent, AppBaseFunctionClass).Parent
         Loop
 
         ' Outside any file loop there is no reader.
@@ -90,7 +90,7 @@ Public MustInherit Class AppBaseFunctionClass
                 path = DirectCast(Parent, AppLoopFileClass).Current.GetPathOfKey
                 Exit Do
             End If
-            Parent = DirectCast(Parent, AppBaseFunctionClass).Parrent
+            Parent = DirectCast(Parent, AppBaseFunctionClass).Parent
         Loop
 
         ' Outside any file loop the count is 0.

@@ -107,10 +107,10 @@ Public Class AppConvertXdwClass
                 Dim wPathFiles As String() = DocuWorks.SplitImage(wTargetPathFileName, wCreateImageTempFolder)
                 For Each wPathFileName As String In wPathFiles
                     '独立ドキュメント作成処理
-                    Dim wTempOutputYpecificPathFileName = Path.Combine(wCreateImageTempFolder, Path.GetFileNameWithoutExtension(wPathFileName) & ".xdw")
+                    Dim wTempOutputSpecificPathFileName = Path.Combine(wCreateImageTempFolder, Path.GetFileNameWithoutExtension(wPathFileName) & ".xdw")
                     wProcessName = "DocuWorks文書変換 分割Tiffファイル変換処理"
-                    DocuWorks.CreateDocumentFromImageFile(wPathFileName, wTempOutputYpecificPathFileName, wPageSelectDetail)
-                    wListFiles.Add(wTempOutputYpecificPathFileName)
+                    DocuWorks.CreateDocumentFromImageFile(wPathFileName, wTempOutputSpecificPathFileName, wPageSelectDetail)
+                    wListFiles.Add(wTempOutputSpecificPathFileName)
                     wProcessName = "DocuWorks文書変換 分割Tiffファイル削除"
                     FileSystemClass.DeleteFile(wPathFileName, 5)
                 Next
@@ -190,11 +190,11 @@ Public Class AppConvertXdwClass
     End Sub
 
     ''' <summary>
-    ''' Sets ZoomDetail, Width and Height in createOpteion from a paper size file entry. The entry
+    ''' Sets ZoomDetail, Width and Height in createOption from a paper size file entry. The entry
     ''' is either the named size or the size nearest the image.
     ''' </summary>
     Private Sub SetPaperSize(ByVal aPaperSizeOption As String, ByVal aPaperSize As String, ByVal aImagePathFileName As String _
-                            , ByVal aExtension As String, ByRef createOpteion As XDW_CREATE_OPTION_EX2)
+                            , ByVal aExtension As String, ByRef createOption As XDW_CREATE_OPTION_EX2)
         Dim wDataClass As New DataClass()
         Call LoadPaperSetting(wDataClass) '用紙サイズ設定ファイル読み込み
 
@@ -236,15 +236,15 @@ Public Class AppConvertXdwClass
                 Else
                     Dim wWork As DataClass = wDataClass.Thread(wPaperSizeType)
                     Dim wPaperWidth As Integer = CInt(wWork.DataValue("W"))
-                    Dim wPaperHeigth As Integer = CInt(wWork.DataValue("H"))
-                    Call SetCreateImageOption(wPaperWidth, wPaperHeigth, wImageWidth, wImageHeight, createOpteion)
+                    Dim wPaperHeight As Integer = CInt(wWork.DataValue("H"))
+                    Call SetCreateImageOption(wPaperWidth, wPaperHeight, wImageWidth, wImageHeight, createOption)
 
                 End If
             Case Else
                 Dim wPaperSizeType As String = ""
                 Dim wMinPaperSizeWork As Integer = 9999999
                 Dim wWkWidth As Integer
-                Dim wWkHeigth As Integer
+                Dim wWkHeight As Integer
                 Dim wMinPaperSize As Integer
                 'イメージファイルサイズに近いフォーマットサイズ検索
                 Dim wBreak As Boolean
@@ -257,8 +257,8 @@ Public Class AppConvertXdwClass
                         With .Thread(wKey)
                             wBreak = True
                             wWkWidth = CInt(.DataValue("W"))
-                            wWkHeigth = CInt(.DataValue("H"))
-                            If wWkWidth > wWkHeigth Then
+                            wWkHeight = CInt(.DataValue("H"))
+                            If wWkWidth > wWkHeight Then
                                 If wImageWidth > wImageHeight Then
                                     wBreak = False
                                 End If
@@ -268,13 +268,13 @@ Public Class AppConvertXdwClass
                                 End If
                             End If
                             If wBreak = False Then
-                                ' Each trial overwrites createOpteion, so the chosen size is
+                                ' Each trial overwrites createOption, so the chosen size is
                                 ' applied again after the loop.
-                                Call SetCreateImageOption(wWkWidth, wWkHeigth, wImageWidth, wImageHeight, createOpteion)
+                                Call SetCreateImageOption(wWkWidth, wWkHeight, wImageWidth, wImageHeight, createOption)
                                 ' A zoom of 85000 scores 15000 and one of 120000 scores 20000, so
                                 ' the first is nearer. Candidates capped at 400000 all score
                                 ' 300000 and tie.
-                                wMinPaperSize = Math.Abs(createOpteion.ZoomDetail.Value - 100000)
+                                wMinPaperSize = Math.Abs(createOption.ZoomDetail.Value - 100000)
                                 If wMinPaperSizeWork > wMinPaperSize Then
                                     wMinPaperSizeWork = wMinPaperSize
                                     wPaperSizeType = wKey
@@ -286,17 +286,17 @@ Public Class AppConvertXdwClass
                     Next
                 End With
                 Dim wPaperWidth As Integer
-                Dim wPaperHeigth As Integer
+                Dim wPaperHeight As Integer
                 ' If no entry matches the image's orientation, the fixed 21000 × 29700 is used.
                 If wPaperSizeType = "" Then
                     wPaperWidth = 21000
-                    wPaperHeigth = 29700
+                    wPaperHeight = 29700
                 Else
                     Dim wWork As DataClass = wDataClass.Thread(wPaperSizeType)
                     wPaperWidth = CInt(wWork.DataValue("W"))
-                    wPaperHeigth = CInt(wWork.DataValue("H"))
+                    wPaperHeight = CInt(wWork.DataValue("H"))
                 End If
-                Call SetCreateImageOption(wPaperWidth, wPaperHeigth, wImageWidth, wImageHeight, createOpteion)
+                Call SetCreateImageOption(wPaperWidth, wPaperHeight, wImageWidth, wImageHeight, createOption)
 
         End Select
 
@@ -308,18 +308,18 @@ Public Class AppConvertXdwClass
     ''' </summary>
     Private Sub SetCreateImageOption(ByVal aPaperWidth As Integer, ByVal aPaperHeight As Integer _
                                      , ByVal originalImageWidth As Long, ByVal originalImageHeight As Long _
-                                     , ByRef createOpteion As XDW_CREATE_OPTION_EX2)
+                                     , ByRef createOption As XDW_CREATE_OPTION_EX2)
 
         '横・縦新サイズ計算
         Dim actualMagnification As Double
         If originalImageWidth > originalImageHeight Then
-            actualMagnification = CDbl(aPaperWidth) / CDbl(originalImageWidth) * 100
+            actualMagnification = aPaperWidth / originalImageWidth * 100
         Else
-            actualMagnification = CDbl(aPaperHeight) / CDbl(originalImageHeight) * 100
+            actualMagnification = aPaperHeight / originalImageHeight * 100
         End If
 
         '新イメージサイズ設定
-        With createOpteion
+        With createOption
             ' Paper height 29700 over image height 59400 gives 50%, stored as 50000. Image height
             ' 3000 gives 990%, stored as 990000, which is capped to 400000. A zero image dimension
             ' makes the ratio infinite, and CInt then throws OverflowException.
@@ -356,12 +356,12 @@ Public Class AppConvertXdwClass
         wDataSaveLoad.Load(aPaperSize, wInitPathFileName, "PaperSize")
     End Sub
 
-    Private Sub RotatePageAuto(ByVal aXdwFileNanme As String)
+    Private Sub RotatePageAuto(ByVal aXdwFileName As String)
         ' Rotates every page, then saves over the same file; the document is closed even when that fails.
-        Dim wDwDoc As DocuWorksDocument = New DocuWorks().OpenDocument(aXdwFileNanme, Nothing, Nothing, Nothing)
+        Dim wDwDoc As DocuWorksDocument = New DocuWorks().OpenDocument(aXdwFileName, Nothing, Nothing, Nothing)
         Try
-            For Each wDoc As DocuWorksPage In wDwDoc.Pages
-                wDoc.RotateAuto()
+            For Each wPage As DocuWorksPage In wDwDoc.Pages
+                wPage.RotateAuto()
             Next
             wDwDoc.Save()
         Finally

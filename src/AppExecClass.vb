@@ -182,7 +182,7 @@ Public Class AppExecClass
             End Try
         End Try
     End Sub
-    Private Sub ShowMeaage()
+    Private Sub ShowMessage()
         Try
             gFormMessage.Show()
         Catch ex As Exception
@@ -233,9 +233,9 @@ Public Class AppExecClass
                                             lFileCopy.Type = AppFileMoveCopyClass.eType.Copy
                                             lFileCopy.Exec()
                                         Case "ConvertXdwType"
-                                            Dim lFileCopy As New AppConvertXdwClass(Me, mBatchKey, vCurrent.Thread(lKey).Thread(.DataValue("Tag")), Me.mDataManager, Me.mFileList, Me.mMsg, vProcLevel, vParent)
-                                            mCurrentProcObject = lFileCopy
-                                            lFileCopy.Exec()
+                                            Dim lConvertXdw As New AppConvertXdwClass(Me, mBatchKey, vCurrent.Thread(lKey).Thread(.DataValue("Tag")), Me.mDataManager, Me.mFileList, Me.mMsg, vProcLevel, vParent)
+                                            mCurrentProcObject = lConvertXdw
+                                            lConvertXdw.Exec()
                                         Case "DeleteFileType"
                                             Dim lFileDelete As New AppDeleteFileClass(Me, mBatchKey, vCurrent.Thread(lKey).Thread(.DataValue("Tag")), Me.mDataManager, Me.mFileList, Me.mMsg, vProcLevel, vParent)
                                             mCurrentProcObject = lFileDelete
@@ -276,15 +276,15 @@ Public Class AppExecClass
                             ' FileListGroup that matches this tree level and the current
                             ' InputFileList process number.
                             Dim lProcNo As Integer = mFileList.GetProcNo("InputFileList")
-                            Dim lCreater As New SqlCreateClass(New SqlModuleSQLite, mFileList.SQL)
-                            lCreater.AddTable("FileListGroup")
-                            lCreater.PushItem("*")
-                            With lCreater.Block("and", "条件", "")
+                            Dim lCreator As New SqlCreateClass(New SqlModuleSQLite, mFileList.SQL)
+                            lCreator.AddTable("FileListGroup")
+                            lCreator.PushItem("*")
+                            With lCreator.Block("and", "条件", "")
                                 .AddOperator("Level", "=", GetTreeLevel(vCurrent.GetPathOfKey), SqlCreateClass.enumDataType.T_STRING, "")
                                 .AddOperator("ProcNo", "=", lProcNo, SqlCreateClass.enumDataType.T_STRING, "")
-                                lCreater.Where = lCreater.Block("条件", "SqlBlockClassNullString", "").CreateWhere
+                                lCreator.Where = lCreator.Block("条件", "SqlBlockClassNullString", "").CreateWhere
                             End With
-                            Dim lReader As MySQLiteDataReader = CType(mFileList.SQL.GetReader(lCreater.CreateSelect), MySQLiteDataReader)
+                            Dim lReader As MySQLiteDataReader = mFileList.SQL.GetReader(lCreator.CreateSelect)
                             Try
                                 With lReader
                                     Do Until .Read = False
@@ -420,8 +420,7 @@ Public Class AppExecClass
     ''' backslashes splits into six parts, giving level 2.
     ''' </summary>
     Private Function GetTreeLevel(vPath As String) As Integer
-        Dim lLevel As Integer = vPath.Split("\").Length
-        Return lLevel - 4
+        Return vPath.Split("\").Length - 4
     End Function
 
     Public Function GetErrorMessage(ex As Exception) As String
@@ -494,11 +493,10 @@ Public Class AppDeleteFileClass
 
     Public Overrides Sub Exec()
         Try
-            Dim lFileCopyFrom As String = ""
-            lFileCopyFrom = ParseMacro("{%GET(FullPathFileName)}")
+            Dim lFilePath As String = ParseMacro("{%GET(FullPathFileName)}")
             ' Deletes the current file of the loop, taken from the FullPathFileName macro.
-            FileSystemClass.DeleteFile(lFileCopyFrom, 5.0)
-            mMsg.MessageOut("[" & ProcName & "] ファイル=""" & lFileCopyFrom & """", "正常", "")
+            FileSystemClass.DeleteFile(lFilePath, 5.0)
+            mMsg.MessageOut("[" & ProcName & "] ファイル=""" & lFilePath & """", "正常", "")
             ' The step result is recorded under ProcName on success and on failure, before any
             ' exception leaves.
             mData.AddObjectByName(ProcName, True, AppDataManagerClass.enumObjectTypeByName.ProcResult)

@@ -146,7 +146,7 @@ Public Class AppFileListClass
                 .AddOperator("ProcName", "=", vProcName, SqlCreateClass.enumDataType.T_STRING)
             End With
             .Where = .Block("条件").CreateWhere
-            With CType(mSQL.GetReader(.CreateSelect), MySQLiteDataReader)
+            With mSQL.GetReader(.CreateSelect)
                 Do While .Read
                     lProcNo = .GetInt32(TABLE_PROC_NO)
                     Exit Do

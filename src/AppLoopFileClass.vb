@@ -48,7 +48,7 @@ Public Class AppLoopFileClass
     ''' </summary>
     Public Overrides Sub Exec()
 
-        Dim vLoopCount As Long
+        Dim lLoopCount As Long
         Dim lBefFileListOfReader As MySQLiteDataReader
         Dim lAftFileList As MySQLiteDataReader
         Dim lErrResume As Boolean
@@ -56,13 +56,13 @@ Public Class AppLoopFileClass
         Dim lErrString As String
         Dim lFilePath As String
 
-        vLoopCount = 1
+        lLoopCount = 1
 
         mMsg.MessageOut("", "SBar", "")
         ' Set this first. Every query in this class filters on mProcNo, so a call made before this
         ' line would match the wrong rows.
         mProcNo = mFileList.GetProcNo("InputFileList")
-        lBefFileListOfReader = Me.GeteSqlOfFileListReader()
+        lBefFileListOfReader = Me.GetFileListReader()
         ' ExecBeforeProc reads this reader to the end and closes it. Do not use it again after
         ' this call.
         Call ExecBeforeProc(lBefFileListOfReader)
@@ -73,8 +73,6 @@ Public Class AppLoopFileClass
         Else
             lErrResume = False
         End If
-
-        Dim lSql As New SqlCreateClass(New SqlModuleSQLite, mFileList.SQL)
 
         ' Each nested file loop gets its own progress bar number. The outermost loop uses 1 and a
         ' loop inside it uses Peek + 1, e.g. 2. Pop at the end gives the number back.
@@ -103,7 +101,7 @@ Public Class AppLoopFileClass
                     Try
                         ' Set before the child steps run, so they can read the 1-based number of
                         ' the current file through LoopCount.
-                        mLoopCount = vLoopCount
+                        mLoopCount = lLoopCount
                         'キャンセルチェック
                         If mAppExec.Cancel Then
                             mMsg.MessageOut("処理をキャンセルしました。", "SBar", "")
@@ -132,7 +130,7 @@ Public Class AppLoopFileClass
                         With mMsg.ProgressBarStack
                             mMsg.CountUp("プログレスバー" & CStr(.Peek), 1)
                         End With
-                        vLoopCount += 1
+                        lLoopCount += 1
                         gFormMain.ChangeNotifyIconCall(FormMain.enumStatusIconType.ok)
 
                     Catch ex As Exception
@@ -149,7 +147,7 @@ Public Class AppLoopFileClass
                         End With
 
                         gFormMain.ChangeNotifyIconCall(FormMain.enumStatusIconType.ng)
-                        vLoopCount += 1
+                        lLoopCount += 1
                     End Try
 
                 Loop
@@ -348,7 +346,7 @@ Public Class AppLoopFileClass
     ''' Only ProcNo filters the source FileList, not Level, so every file of this job's input list
     ''' is read.
     ''' </summary>
-    Private Function GeteSqlOfFileListReader() As MySQLiteDataReader
+    Private Function GetFileListReader() As MySQLiteDataReader
         Dim lSql As New SqlCreateClass(New SqlModuleSQLite, mFileList.SQL)
         Dim lWhere As SqlBlockClass
 
@@ -378,7 +376,7 @@ Public Class AppLoopFileClass
 
         With lSql
             lWhere = .Block("and", "条件", "")
-            lWhere.AddOperator("Level", "=", CStr(GetTreeLevel(mCurrent.GetPathOfKey)) - 1, SqlCreateClass.enumDataType.T_STRING, "")
+            lWhere.AddOperator("Level", "=", GetTreeLevel(mCurrent.GetPathOfKey) - 1, SqlCreateClass.enumDataType.T_STRING, "")
             lWhere.AddOperator("ProcNo", "=", mProcNo, SqlCreateClass.enumDataType.T_NUMERIC, "")
             .Where = .Block("条件", "SqlBlockClassNullString", "").CreateWhere
             .OtherOption = "order by No asc"

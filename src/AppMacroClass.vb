@@ -415,14 +415,14 @@ Public Class AppMacroClass
     ''' </summary>
     Public Function GetFileCount() As String
         Dim vProcObject As Object = mAppExec.CurrentProcObject
-        ' Walks up the Parrent chain from the running procedure to the AppExecClass root, so the
+        ' Walks up the Parent chain from the running procedure to the AppExecClass root, so the
         ' nearest enclosing file loop wins. Outside any loop the result is "0". Every object in
         ' the chain before the root must be an AppBaseFunctionClass, or DirectCast throws.
         Do Until TypeOf vProcObject Is AppExecClass
             If TypeOf vProcObject Is AppLoopFileClass Then
                 Return DirectCast(vProcObject, AppLoopFileClass).FileCount.ToString
             End If
-            vProcObject = DirectCast(vProcObject, AppBaseFunctionClass).Parrent
+            vProcObject = DirectCast(vProcObject, AppBaseFunctionClass).Parent
         Loop
 
         Return "0"
@@ -437,7 +437,7 @@ Public Class AppMacroClass
             If TypeOf vProcObject Is AppLoopFileClass Then
                 Return DirectCast(vProcObject, AppLoopFileClass).LoopCount.ToString
             End If
-            vProcObject = DirectCast(vProcObject, AppBaseFunctionClass).Parrent
+            vProcObject = DirectCast(vProcObject, AppBaseFunctionClass).Parent
         Loop
 
         Return "0"
@@ -453,7 +453,7 @@ Public Class AppMacroClass
             If TypeOf vProcObject Is AppLoopFileClass Then
                 Return DirectCast(vProcObject, AppLoopFileClass).CurrentFilePath
             End If
-            vProcObject = DirectCast(vProcObject, AppBaseFunctionClass).Parrent
+            vProcObject = DirectCast(vProcObject, AppBaseFunctionClass).Parent
         Loop
 
         Return ""
@@ -462,18 +462,18 @@ Public Class AppMacroClass
     ''' <summary>
     ''' 現在のループファイルリストを返す
     ''' </summary>
-    Private Function GetCurrentLoopFileList(ByVal vDelimiter As String, ByVal vMode As String, Optional ByVal vStartQuart As String = Nothing, Optional ByVal vEndQuart As String = Nothing) As String
+    Private Function GetCurrentLoopFileList(ByVal vDelimiter As String, ByVal vMode As String, Optional ByVal vStartQuote As String = Nothing, Optional ByVal vEndQuote As String = Nothing) As String
         ' The start quote is used on both sides unless an end quote is given. Example: delimiter
         ' ",", start quote a double quote, and files a.pdf and b.pdf give "a.pdf","b.pdf".
         Dim vText As String = ""
         Dim vSQ As String = ""
         Dim vEQ As String = ""
-        If vStartQuart IsNot Nothing Then
-            vSQ = vStartQuart
-            vEQ = vStartQuart
+        If vStartQuote IsNot Nothing Then
+            vSQ = vStartQuote
+            vEQ = vStartQuote
         End If
-        If vEndQuart IsNot Nothing Then
-            vEQ = vEndQuart
+        If vEndQuote IsNot Nothing Then
+            vEQ = vEndQuote
         End If
         Dim fr As System.Data.SQLite.SQLiteDataReader = Me.mAppExec.CurrentProcObject.GetCurrentLoopFileListReader
         With fr
@@ -605,7 +605,7 @@ Public Class AppMacroClass
                 'バージョン2.1.3より前のシステムデータからバージョン2.1.3で作成したンステムデータ設定時のTreeDB構造には存在しないが
                 'その後NoCheckHostのチェックを外した時にTreeDBのデータ上そのデーターは消されるため、実行時に既定の値をセットする必要がない
                 Dim vNoCheckHost As String = If(.Exists("chkMailServerNoCheckHost"), .Thread("chkMailServerNoCheckHost").DataValue("Checked"), "False")
-                smtp.NoCheckCertificateHostName = If(vNoCheckHost = "True", True, False)
+                smtp.NoCheckCertificateHostName = vNoCheckHost = "True"
                 smtp.SmtpServer = .Thread("txtMailServerSmtpServer").DataValue("Text")
                 If .Thread("chkMailServerSmtpAuth").DataValue("Checked") = "True" Then
                     If .Thread("cboMailServerSmtpAuthMode").DataValue("SelectedValue") = "CramMd5" Then
@@ -754,7 +754,7 @@ Public Class AppMacroClass
             ' Group 0, the whole match, is skipped. Groups of match n go to the list named prefix
             ' plus n. Example: prefix "G" and two matches give lists G1 and G2.
             For i As Integer = 1 To vMatch.Groups.Count - 1
-                Me.mUserData.CreateThread(vGroupHead & CType(vNum, String)).AddData(vMatch.Groups(i).Value)
+                Me.mUserData.CreateThread(vGroupHead & vNum).AddData(vMatch.Groups(i).Value)
             Next
             vNum += 1
         Next
@@ -771,7 +771,6 @@ Public Class AppMacroClass
         End If
 
         Dim objReader As New StreamReader(vArray(0).ToString, Encoding.Default)
-        Dim sBuffer As String = String.Empty
         Dim vHead As String = objReader.ReadLine
         objReader.Close()
         Return vHead
@@ -787,15 +786,13 @@ Public Class AppMacroClass
         ' Tabs and line breaks are escaped so that each value stays on one line with a single tab,
         ' which lets LoadUserData split it back apart. CrLf is replaced before the lone Cr and Lf,
         ' so a Windows line break becomes one "[!CrLf]" token rather than "[!Cr][!Lf]".
-        Dim vBuff As String = Replace(Replace(Replace(Replace(vText, vbTab, "[!Tab]"), vbCrLf, "[!CrLf]"), vbCr, "[!Cr]"), vbLf, "[!Lf]")
-        Return vBuff
+        Return Replace(Replace(Replace(Replace(vText, vbTab, "[!Tab]"), vbCrLf, "[!CrLf]"), vbCr, "[!Cr]"), vbLf, "[!Lf]")
     End Function
 
     Private Function StringDecode(ByVal vText As String) As String
         ' Reverses StringEncode. A saved value that already contained one of these bracket tokens
         ' as plain text comes back as the matching control character.
-        Dim vBuff As String = Replace(Replace(Replace(Replace(vText, "[!Tab]", vbTab), "[!CrLf]", vbCrLf), "[!Cr]", vbCr), "[!Lf]", vbLf)
-        Return vBuff
+        Return Replace(Replace(Replace(Replace(vText, "[!Tab]", vbTab), "[!CrLf]", vbCrLf), "[!Cr]", vbCr), "[!Lf]", vbLf)
     End Function
 
 End Class

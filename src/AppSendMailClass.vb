@@ -17,9 +17,8 @@ Public Class AppSendMailClass
     ' メール送信処理実行
     Public Overrides Sub Exec()
         Try
-            Dim filePath As String = ""
             ' Used only when the current file itself is attached.
-            filePath = ParseMacro("{%GET(FullPathFileName)}")
+            Dim filePath As String = ParseMacro("{%GET(FullPathFileName)}")
 
             Dim serverSettingName As String = mCurrent.Thread("cboSendMailSmtpServer").DataValue("SelectedValue")
             ' The server is found by its display name in Home/MailServerList. An unknown name
