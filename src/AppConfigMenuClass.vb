@@ -77,7 +77,7 @@ Public Class AppConfigMenuClass
     End Sub
 
     'メール送信(スケジュール毎)ノード
-    Public Sub AddCustomMenuOfProcNodeForSendMailSchedele(ByVal pClick As dClick)
+    Public Sub AddCustomMenuOfProcNodeForSendMailSchedule(ByVal pClick As dClick)
         AddNodeMenu(pClick, mTreeNode, "Proc", False)
         AddDeleteMenu(pClick, "DeleteProc")
     End Sub

@@ -1,7 +1,7 @@
 Imports BelvoRo.Control
 
 ''' <summary>
-''' Builds the text-box context menu of macro placeholders. Custom01_Click pastes the clicked item's
+''' Builds the text-box context menu of macro placeholders. MacroMenuItem_Click pastes the clicked item's
 ''' Tag, so every item relies on carrying its macro text there.
 ''' </summary>
 Public Class AppMacroMenuClass
@@ -17,7 +17,7 @@ Public Class AppMacroMenuClass
     Public Sub AddCustomMenuOfTextBox()
         ' One handler serves every item. What gets pasted depends only on the clicked item's Tag,
         ' never on its name or label.
-        Dim procMenuClick As BaseContextMenuClass.dClick = AddressOf Custom01_Click
+        Dim procMenuClick As BaseContextMenuClass.dClick = AddressOf MacroMenuItem_Click
 
         '最初のサブメニューを追加
         With AddSubMenu(mContextMenuStrip.Items, "Sub1", "マクロ")
@@ -97,7 +97,7 @@ Public Class AppMacroMenuClass
         End With
     End Sub
 
-    Friend Sub Custom01_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Friend Sub MacroMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs)
         Dim ControlObj As Control = GetActiveControl(mForm.ActiveControl)
 
         ' This compares the exact runtime type name. Subclasses of TextBox and other editable

@@ -46,7 +46,7 @@ Partial Public Class FormConfig
     ''' <param name="sender"></param>
     ''' <param name="e"></param>
     ''' <remarks></remarks>
-    Private Sub frmTreeConnfig_Load(sender As Object, e As System.EventArgs) Handles MyBase.Load
+    Private Sub FormConfig_Load(sender As Object, e As System.EventArgs) Handles MyBase.Load
         Try
             '画面サイズ設定
             Me.Width = 640
@@ -465,7 +465,7 @@ Partial Public Class FormConfig
         mContextMenu = New AppConfigMenuClass(Me, vTreeNode, mTreeCtrl)
         With mContextMenu
             .MenuItemClear()
-            .AddCustomMenuOfProcNodeForSendMailSchedele(d) '14/6/4
+            .AddCustomMenuOfProcNodeForSendMailSchedule(d) '14/6/4
         End With
     End Sub
 

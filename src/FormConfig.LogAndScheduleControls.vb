@@ -24,17 +24,17 @@ Partial Public Class FormConfig
     ''' collected.
     ''' </summary>
     Private Sub InitializeControlOnIfType(ByVal vNode As TreeNode)
-        Dim vSameNameNodeList As ArrayList = New ArrayList
+        Dim lPrevProcList As ArrayList = New ArrayList
         For Each tNode As TreeNode In mTreeCtrl.GetNodes(vNode)
             If tNode.Name = vNode.Name Then Exit For
             If tNode.Tag <> "IfType" AndAlso tNode.Tag <> "NotifyType" Then
-                vSameNameNodeList.Add(tNode.Text)
+                lPrevProcList.Add(tNode.Text)
             End If
         Next
         'IfProcListボックス
-        Dim vList = New ArrayList
-        With vList
-            For Each s As String In vSameNameNodeList
+        Dim lIfProcListArr = New ArrayList
+        With lIfProcListArr
+            For Each s As String In lPrevProcList
                 ' Key and display text are the same node text, so the checked value is the process
                 ' name itself.
                 .Add(New KeyValuePair(Of String, String)(s, s))
@@ -47,8 +47,8 @@ Partial Public Class FormConfig
             .Items.Clear()
             ' An empty list is never bound, so the box stays empty and SelectedIndex is not set on
             ' zero items.
-            If vList.Count > 0 Then
-                .DataSource = vList
+            If lIfProcListArr.Count > 0 Then
+                .DataSource = lIfProcListArr
                 .DisplayMember = "Value"
                 .ValueMember = "Key"
                 .SelectedIndex = 0
@@ -59,13 +59,13 @@ Partial Public Class FormConfig
             End If
         End With
         'OR．ANDボックス
-        Dim vList2 = New ArrayList
-        With vList2
+        Dim lIfAndOrArr = New ArrayList
+        With lIfAndOrArr
             .Add(New KeyValuePair(Of String, String)("And", "すべて"))
             .Add(New KeyValuePair(Of String, String)("Or", "どれか一つでも"))
         End With
         With cboIfAndOr
-            .DataSource = vList2
+            .DataSource = lIfAndOrArr
             .DisplayMember = "Value"
             .ValueMember = "Key"
             .SelectedValue = "And"
@@ -76,13 +76,13 @@ Partial Public Class FormConfig
             End If
         End With
         'OK,NGボックス
-        Dim vList3 = New ArrayList
-        With vList3
+        Dim lIfOkNgArr = New ArrayList
+        With lIfOkNgArr
             .Add(New KeyValuePair(Of String, String)("Ok", "正常"))
             .Add(New KeyValuePair(Of String, String)("Ng", "エラー"))
         End With
         With cboIfOkNg
-            .DataSource = vList3
+            .DataSource = lIfOkNgArr
             .DisplayMember = "Value"
             .ValueMember = "Key"
             .SelectedValue = "Ok"
@@ -403,15 +403,14 @@ Partial Public Class FormConfig
                 Dim vMsgObject As ListViewMessage = New ListViewMessage(livGlobalDataList, "", ListViewMessage.eListSequence.Tail, -1)
                 vMsgObject.NameOfMessage = "Name"
                 .RegisterObject("GlobalData", livGlobalDataList.Name, vMsgObject)
-                Dim vMsg As ListViewMessage = DirectCast(.GetObject("GlobalData", livGlobalDataList.Name), ListViewMessage)
                 If chkGlobalDataMultiLine.Checked = True Then
                     ' The stored text "複数行" is compared when an item is selected again. Both
                     ' places must use the same string or the checkbox will not be restored.
-                    vMsg.SetSubItemMessage("MultiLine", "複数行")
+                    vMsgObject.SetSubItemMessage("MultiLine", "複数行")
                 Else
-                    vMsg.SetSubItemMessage("MultiLine", "1行")
+                    vMsgObject.SetSubItemMessage("MultiLine", "1行")
                 End If
-                vMsg.SetSubItemMessage("String", txtGlobalDataString.Text)
+                vMsgObject.SetSubItemMessage("String", txtGlobalDataString.Text)
                 .MessageOut(txtGlobalDataName.Text, "GlobalData", txtGlobalDataName.Text)
             End With
         Catch ex As Exception

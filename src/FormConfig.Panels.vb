@@ -13,7 +13,7 @@ Partial Public Class FormConfig
         ' text that was entered.
         If vGroupName = "MailServerType" Then
             Dim lThread As TechnoStyle.TreeDBClass = vData.Thread("MailServerType").CreateThread("txtMailServerSmtpAuthPassword")
-            txtMailServerSmtpAuthPassword.Text = TechnoStyle.CryptRc4Class.DecryptString(lThread.DataValue("Text"), "<SMTP_PASSWORD_KEY>")
+            txtMailServerSmtpAuthPassword.Text = TechnoStyle.CryptRc4Class.DecryptString(lThread.DataValue("Text"), AppMacroClass.SMTP_PASS)
             lThread = Nothing
         End If
     End Sub
@@ -27,7 +27,7 @@ Partial Public Class FormConfig
             lThread.AddData("TextBox", "Type")
             ' Only the encrypted form of the password is written. The key must stay identical to
             ' the one in mTreeCtrl_eCustomLoad.
-            lThread.AddData(TechnoStyle.CryptRc4Class.CryptString(txtMailServerSmtpAuthPassword.Text, "<SMTP_PASSWORD_KEY>"), "Text")
+            lThread.AddData(TechnoStyle.CryptRc4Class.CryptString(txtMailServerSmtpAuthPassword.Text, AppMacroClass.SMTP_PASS), "Text")
         End If
     End Sub
 
@@ -343,10 +343,10 @@ Partial Public Class FormConfig
             lColumn2.Name = "File"
             lColumn2.Width = 120
             lColumn2.TextAlign = HorizontalAlignment.Left
-            Dim lColumn9 = .Columns.Add("下位フォルダ検索")
-            lColumn9.Name = "UnderFolder"
-            lColumn9.Width = 120
-            lColumn9.TextAlign = HorizontalAlignment.Left
+            Dim lColumn3 = .Columns.Add("下位フォルダ検索")
+            lColumn3.Name = "UnderFolder"
+            lColumn3.Width = 120
+            lColumn3.TextAlign = HorizontalAlignment.Left
         End With
     End Sub
 
@@ -365,14 +365,14 @@ Partial Public Class FormConfig
         chkMoveCopyRename.Checked = False
         txtMoveCopyRename.Text = ""
 
-        Dim lConvertOverLapArr As ArrayList = New ArrayList()
-        With lConvertOverLapArr
+        Dim lOverlapArr As ArrayList = New ArrayList()
+        With lOverlapArr
             .Add(New KeyValuePair(Of String, String)("AddSeqNo", "ファイル名に連番を付与する"))
             .Add(New KeyValuePair(Of String, String)("OverWrite", "上書きする"))
             .Add(New KeyValuePair(Of String, String)("None", "移動しない"))
         End With
         With cboMoveCopyOverlap
-            .DataSource = lConvertOverLapArr
+            .DataSource = lOverlapArr
             .DisplayMember = "Value"
             .ValueMember = "Key"
             .SelectedValue = "AddSeqNo"
@@ -392,14 +392,14 @@ Partial Public Class FormConfig
         chkMoveCopyRename.Checked = False
         txtMoveCopyRename.Text = ""
 
-        Dim lConvertOverLapArr As ArrayList = New ArrayList()
-        With lConvertOverLapArr
+        Dim lOverlapArr As ArrayList = New ArrayList()
+        With lOverlapArr
             .Add(New KeyValuePair(Of String, String)("AddSeqNo", "ファイル名に連番を付与する"))
             .Add(New KeyValuePair(Of String, String)("OverWrite", "上書きする"))
             .Add(New KeyValuePair(Of String, String)("None", "コピーしない"))
         End With
         With cboMoveCopyOverlap
-            .DataSource = lConvertOverLapArr
+            .DataSource = lOverlapArr
             .DisplayMember = "Value"
             .ValueMember = "Key"
             .SelectedValue = "AddSeqNo"

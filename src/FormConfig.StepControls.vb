@@ -37,7 +37,6 @@ Partial Public Class FormConfig
             }
             'メッセージコントローラー登録
             mes_ctrl.RegisterObject("ファイル検索", livWatchFolder.Name, msg)
-            msg = CType(mes_ctrl.GetObject("ファイル検索", livWatchFolder.Name), ListViewMessage)
             ' The sub-item names "File" and "UnderFolder" are the keys read back when a row is
             ' selected.
             msg.SetSubItemMessage("File", txtWatchFolderSearchFile.Text)
@@ -436,11 +435,11 @@ Partial Public Class FormConfig
                 .ReceiveTimeout = 30000
             }
 
-            Dim intTemp As Integer
+            Dim lPort As Integer
             ' TryParse accepts any Int32, e.g. "-1" or "99999". Only non-numeric text stops the
             ' send here.
-            If Integer.TryParse(txtMailServerSmtpPort.Text, intTemp) Then
-                SMTP.Port = intTemp
+            If Integer.TryParse(txtMailServerSmtpPort.Text, lPort) Then
+                SMTP.Port = lPort
             Else
                 Throw New Exception("ポートは数字を入力してください。")
             End If

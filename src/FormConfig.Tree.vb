@@ -173,14 +173,14 @@ Partial Public Class FormConfig
                     lTree.TreeData = mSetting
                     lTree.Save()
                     'メインのデータをテンポラリにコピー
-                    Dim lTree2 As TreeDBClass = mSetting.ThreadOfPath(mTreeCtrl.GetFullPathOfKey(mContextMenu.TreeNode))
+                    Dim lBatchSetting As TreeDBClass = mSetting.ThreadOfPath(mTreeCtrl.GetFullPathOfKey(mContextMenu.TreeNode))
                     'テンポラリをクリアする
                     mSetting.CreateThread("temp").Clear()
 
                     'コピーの始点パスをファイルフォルダ内のパスから相対パスを作成し、末尾に\を付与する
                     Dim wCopyFromPath As String = mTreeCtrl.GetFullPathOfKey(mContextMenu.TreeNode) + "\"
                     'コピーの終点パスを作成する
-                    Dim wCopyToPath As String = "\temp\" + lTree2.Name + "\"
+                    Dim wCopyToPath As String = "\temp\" + lBatchSetting.Name + "\"
 
                     'メインからテンポラリにコピーをする
                     mSetting.CopyThread(wCopyFromPath, wCopyToPath)
